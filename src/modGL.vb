@@ -851,6 +851,7 @@ Module modGL
         ' Only the text after the first ":" is kept, so "D:\x" and "C:\x" give the same key. A
         ' leading "\\" (UNC path) is dropped as well, so the server name becomes the first part of
         ' the key.
+        vPath = Replace(vPath, "/", "\")
         If InStr(vPath, ":") > 0 Then
             vPath = Mid(vPath, InStr(vPath, ":") + 1)
         ElseIf Mid(vPath, 1, 2) = "\\" Then
@@ -949,11 +950,11 @@ Module modGL
         Dim liCont As Long
         Dim liCont2 As Integer = 0
         vFile = Trim(vFile)
-        If InStr(vFile, "\") > 0 Or InStr(vFile, ":") > 0 Then
+        If InStr(vFile, "\") > 0 Or InStr(vFile, ":") > 0 Or InStr(vFile, "/") > 0 Then
             ' Scans from the right so that the last separator wins. The InStr test above
             ' guarantees at least one separator, so this loop always assigns a result.
             For liCont = Len(vFile) To 1 Step -1
-                If Mid(vFile, liCont, 1) = "\" Or Mid(vFile, liCont, 1) = ":" Then
+                If Mid(vFile, liCont, 1) = "\" Or Mid(vFile, liCont, 1) = ":" Or Mid(vFile, liCont, 1) = "/" Then
                     ' The separator itself is not included, so "C:\Nfe\" gives "C:\Nfe" and
                     ' "\nota.xml" gives "".
                     gFunGetPathName = Mid(vFile, 1, liCont - 1)

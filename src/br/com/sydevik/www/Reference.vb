@@ -287,6 +287,18 @@ Namespace br.com.sydevik.www
             End Get
         End Property
     End Class
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.3053")>  _
+    Public Delegate Sub verificaCNPJCompletedEventHandler(ByVal sender As Object, ByVal e As verificaCNPJCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.3053")>  _
+    Public Delegate Sub cadastraempresaCompletedEventHandler(ByVal sender As Object, ByVal e As cadastraempresaCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.3053")>  _
+    Public Delegate Sub gravalogCompletedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.3053")>  _
+    Public Delegate Sub verificaregistroCompletedEventHandler(ByVal sender As Object, ByVal e As verificaregistroCompletedEventArgs)
+
 End Namespace
 
 <System.CodeDom.Compiler.GeneratedCodeAttribute("wsdl", "2.0.50727.42"),  _
@@ -355,6 +367,9 @@ Public Class CadConsultaCadastro
         MyBase.CancelAsync(userState)
     End Sub
 End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("wsdl", "2.0.50727.42")>  _
+Public Delegate Sub consultaCadastroCompletedEventHandler(ByVal sender As Object, ByVal e As consultaCadastroCompletedEventArgs)
 
 <System.CodeDom.Compiler.GeneratedCodeAttribute("wsdl", "2.0.50727.42"),  _
  System.ComponentModel.DesignerCategoryAttribute("code"),  _
@@ -460,6 +475,9 @@ Public Class CadConsultaCadastro2
     End Sub
 End Class
 
+<System.CodeDom.Compiler.GeneratedCodeAttribute("wsdl", "2.0.50727.42")>  _
+Public Delegate Sub consultaCadastro2CompletedEventHandler(ByVal sender As Object, ByVal e As consultaCadastro2CompletedEventArgs)
+
 <System.Diagnostics.DebuggerStepThroughAttribute(),  _
  System.ComponentModel.DesignerCategoryAttribute("code"),  _
  System.CodeDom.Compiler.GeneratedCodeAttribute("wsdl", "2.0.50727.42")>  _
@@ -480,6 +498,236 @@ Public Class consultaCadastro2CompletedEventArgs
             Return CType(Me.results(0),System.Xml.XmlNode)
         End Get
     End Property
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("wsdl", "2.0.50727.42"),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code"),  _
+ System.Web.Services.WebServiceBindingAttribute(Name:="NfeRecepcao2Soap12", [Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeRecepcao2")>  _
+Public Class NfeRecepcao2
+    Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+    
+    Private nfeCabecMsgValueField As nfeCabecMsg
+    
+    Public Sub New()
+        MyBase.New
+        Me.SoapVersion = System.Web.Services.Protocols.SoapProtocolVersion.Soap12
+        Me.Url = gURL_NfeRecepcao
+    End Sub
+    
+    Public Property nfeCabecMsgValue() As nfeCabecMsg
+        Get
+            Return Me.nfeCabecMsgValueField
+        End Get
+        Set
+            Me.nfeCabecMsgValueField = value
+        End Set
+    End Property
+    
+    <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.portalfiscal.inf.br/nfe/wsdl/NfeRecepcao2/nfeRecepcaoLote2", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Bare),  _
+     System.Web.Services.Protocols.SoapHeaderAttribute("nfeCabecMsgValue", Direction:=System.Web.Services.Protocols.SoapHeaderDirection.InOut)>  _
+    Public Function nfeRecepcaoLote2(<System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeRecepcao2")> ByVal nfeDadosMsg As System.Xml.XmlNode) As <System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeRecepcao2")> System.Xml.XmlNode
+        Dim results() As Object = Me.Invoke("nfeRecepcaoLote2", New Object() {nfeDadosMsg})
+        Return CType(results(0),System.Xml.XmlNode)
+    End Function
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("wsdl", "2.0.50727.42"),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code"),  _
+ System.Web.Services.WebServiceBindingAttribute(Name:="NfeRetRecepcao2Soap12", [Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeRetRecepcao2")>  _
+Public Class NfeRetRecepcao2
+    Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+    
+    Private nfeCabecMsgValueField As nfeCabecMsg
+    
+    Public Sub New()
+        MyBase.New
+        Me.SoapVersion = System.Web.Services.Protocols.SoapProtocolVersion.Soap12
+        Me.Url = gURL_NfeRetRecepcao
+    End Sub
+    
+    Public Property nfeCabecMsgValue() As nfeCabecMsg
+        Get
+            Return Me.nfeCabecMsgValueField
+        End Get
+        Set
+            Me.nfeCabecMsgValueField = value
+        End Set
+    End Property
+    
+    <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.portalfiscal.inf.br/nfe/wsdl/NfeRetRecepcao2/nfeRetRecepcao2", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Bare),  _
+     System.Web.Services.Protocols.SoapHeaderAttribute("nfeCabecMsgValue", Direction:=System.Web.Services.Protocols.SoapHeaderDirection.InOut)>  _
+    Public Function nfeRetRecepcao2(<System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeRetRecepcao2")> ByVal nfeDadosMsg As System.Xml.XmlNode) As <System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeRetRecepcao2")> System.Xml.XmlNode
+        Dim results() As Object = Me.Invoke("nfeRetRecepcao2", New Object() {nfeDadosMsg})
+        Return CType(results(0),System.Xml.XmlNode)
+    End Function
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("wsdl", "2.0.50727.42"),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code"),  _
+ System.Web.Services.WebServiceBindingAttribute(Name:="NfeConsulta2Soap12", [Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeConsulta2")>  _
+Public Class NfeConsulta2
+    Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+    
+    Private nfeCabecMsgValueField As nfeCabecMsg
+    
+    Public Sub New()
+        MyBase.New
+        Me.SoapVersion = System.Web.Services.Protocols.SoapProtocolVersion.Soap12
+        Me.Url = gURL_NfeConsulta
+    End Sub
+    
+    Public Property nfeCabecMsgValue() As nfeCabecMsg
+        Get
+            Return Me.nfeCabecMsgValueField
+        End Get
+        Set
+            Me.nfeCabecMsgValueField = value
+        End Set
+    End Property
+    
+    <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.portalfiscal.inf.br/nfe/wsdl/NfeConsulta2/nfeConsultaNF2", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Bare),  _
+     System.Web.Services.Protocols.SoapHeaderAttribute("nfeCabecMsgValue", Direction:=System.Web.Services.Protocols.SoapHeaderDirection.InOut)>  _
+    Public Function nfeConsultaNF2(<System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeConsulta2")> ByVal nfeDadosMsg As System.Xml.XmlNode) As <System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeConsulta2")> System.Xml.XmlNode
+        Dim results() As Object = Me.Invoke("nfeConsultaNF2", New Object() {nfeDadosMsg})
+        Return CType(results(0),System.Xml.XmlNode)
+    End Function
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("wsdl", "2.0.50727.42"),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code"),  _
+ System.Web.Services.WebServiceBindingAttribute(Name:="NfeCancelamento2Soap12", [Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeCancelamento2")>  _
+Public Class NfeCancelamento2
+    Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+    
+    Private nfeCabecMsgValueField As nfeCabecMsg
+    
+    Public Sub New()
+        MyBase.New
+        Me.SoapVersion = System.Web.Services.Protocols.SoapProtocolVersion.Soap12
+        Me.Url = gURL_NfeCancelamento
+    End Sub
+    
+    Public Property nfeCabecMsgValue() As nfeCabecMsg
+        Get
+            Return Me.nfeCabecMsgValueField
+        End Get
+        Set
+            Me.nfeCabecMsgValueField = value
+        End Set
+    End Property
+    
+    <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.portalfiscal.inf.br/nfe/wsdl/NfeCancelamento2/nfeCancelamentoNF2", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Bare),  _
+     System.Web.Services.Protocols.SoapHeaderAttribute("nfeCabecMsgValue", Direction:=System.Web.Services.Protocols.SoapHeaderDirection.InOut)>  _
+    Public Function nfeCancelamentoNF2(<System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeCancelamento2")> ByVal nfeDadosMsg As System.Xml.XmlNode) As <System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeCancelamento2")> System.Xml.XmlNode
+        Dim results() As Object = Me.Invoke("nfeCancelamentoNF2", New Object() {nfeDadosMsg})
+        Return CType(results(0),System.Xml.XmlNode)
+    End Function
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("wsdl", "2.0.50727.42"),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code"),  _
+ System.Web.Services.WebServiceBindingAttribute(Name:="NfeInutilizacao2Soap12", [Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeInutilizacao2")>  _
+Public Class NfeInutilizacao2
+    Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+    
+    Private nfeCabecMsgValueField As nfeCabecMsg
+    
+    Public Sub New()
+        MyBase.New
+        Me.SoapVersion = System.Web.Services.Protocols.SoapProtocolVersion.Soap12
+        Me.Url = gURL_NfeInutilizacao
+    End Sub
+    
+    Public Property nfeCabecMsgValue() As nfeCabecMsg
+        Get
+            Return Me.nfeCabecMsgValueField
+        End Get
+        Set
+            Me.nfeCabecMsgValueField = value
+        End Set
+    End Property
+    
+    <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.portalfiscal.inf.br/nfe/wsdl/NfeInutilizacao2/nfeInutilizacaoNF2", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Bare),  _
+     System.Web.Services.Protocols.SoapHeaderAttribute("nfeCabecMsgValue", Direction:=System.Web.Services.Protocols.SoapHeaderDirection.InOut)>  _
+    Public Function nfeInutilizacaoNF2(<System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeInutilizacao2")> ByVal nfeDadosMsg As System.Xml.XmlNode) As <System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeInutilizacao2")> System.Xml.XmlNode
+        Dim results() As Object = Me.Invoke("nfeInutilizacaoNF2", New Object() {nfeDadosMsg})
+        Return CType(results(0),System.Xml.XmlNode)
+    End Function
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("wsdl", "2.0.50727.42"),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code"),  _
+ System.Web.Services.WebServiceBindingAttribute(Name:="RecepcaoEventoSoap12", [Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/RecepcaoEvento")>  _
+Public Class RecepcaoEvento
+    Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+    
+    Private nfeCabecMsgValueField As nfeCabecMsg
+    
+    Public Sub New()
+        MyBase.New
+        Me.SoapVersion = System.Web.Services.Protocols.SoapProtocolVersion.Soap12
+        Me.Url = gURL_RecepcaoEvento
+    End Sub
+    
+    Public Property nfeCabecMsgValue() As nfeCabecMsg
+        Get
+            Return Me.nfeCabecMsgValueField
+        End Get
+        Set
+            Me.nfeCabecMsgValueField = value
+        End Set
+    End Property
+    
+    <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.portalfiscal.inf.br/nfe/wsdl/RecepcaoEvento/nfeRecepcaoEvento", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Bare),  _
+     System.Web.Services.Protocols.SoapHeaderAttribute("nfeCabecMsgValue", Direction:=System.Web.Services.Protocols.SoapHeaderDirection.InOut)>  _
+    Public Function nfeRecepcaoEvento(<System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/RecepcaoEvento")> ByVal nfeDadosMsg As System.Xml.XmlNode) As <System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/RecepcaoEvento")> System.Xml.XmlNode
+        Dim results() As Object = Me.Invoke("nfeRecepcaoEvento", New Object() {nfeDadosMsg})
+        Return CType(results(0),System.Xml.XmlNode)
+    End Function
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("wsdl", "2.0.50727.42"),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code"),  _
+ System.Web.Services.WebServiceBindingAttribute(Name:="NfeCancelamentoSoapBinding", [Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeCancelamento")>  _
+Public Class NfeCancelamento
+    Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+    
+    Public Sub New()
+        MyBase.New
+        Me.Url = gURL_NfeCancelamento
+    End Sub
+    
+    <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.portalfiscal.inf.br/nfe/wsdl/NfeCancelamento/nfeCancelamentoNF", RequestNamespace:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeCancelamento", ResponseNamespace:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeCancelamento", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+    Public Function nfeCancelamentoNF(ByVal nfeCabecMsg As String, ByVal nfeDadosMsg As String) As String
+        Dim results() As Object = Me.Invoke("nfeCancelamentoNF", New Object() {nfeCabecMsg, nfeDadosMsg})
+        Return CType(results(0),String)
+    End Function
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("wsdl", "2.0.50727.42"),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code"),  _
+ System.Web.Services.WebServiceBindingAttribute(Name:="NfeInutilizacaoSoapBinding", [Namespace]:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeInutilizacao")>  _
+Public Class NfeInutilizacao
+    Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+    
+    Public Sub New()
+        MyBase.New
+        Me.Url = gURL_NfeInutilizacao
+    End Sub
+    
+    <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.portalfiscal.inf.br/nfe/wsdl/NfeInutilizacao/nfeInutilizacaoNF", RequestNamespace:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeInutilizacao", ResponseNamespace:="http://www.portalfiscal.inf.br/nfe/wsdl/NfeInutilizacao", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+    Public Function nfeInutilizacaoNF(ByVal nfeCabecMsg As String, ByVal nfeDadosMsg As String) As String
+        Dim results() As Object = Me.Invoke("nfeInutilizacaoNF", New Object() {nfeCabecMsg, nfeDadosMsg})
+        Return CType(results(0),String)
+    End Function
 End Class
 
 ''' <summary>
