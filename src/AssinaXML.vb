@@ -22,7 +22,7 @@ Namespace AssinaXML
             oStore.Open(OpenFlags.ReadOnly)
             Try
                 For Each oCert As X509Certificate2 In oStore.Certificates
-                    If oCert.HasPrivateKey And (Trim(vNome) = "" Or oCert.Subject = Trim(vNome)) Then
+                    If (Trim(vNome) = "" And oCert.HasPrivateKey) Or oCert.Subject = Trim(vNome) Then
                         Return oCert
                     End If
                 Next
