@@ -2,20 +2,21 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub SalvarStoresTheServiceAddressesOfTheChosenState()
-        Dim esperado As String = ""
+        Dim esperado As String = "", uf As String = ""
         RunSta(Sub() Call New ValvoRio.modEnvia().mSubCriaParametros(1),
                Sub(f)
                    Dim p = TryCast(f, ValvoRio.frmParametro)
                    If p Is Nothing Then Exit Sub
-                   p.cboEstado.SelectedValue = "RS"
-                   esperado = ValvoRio.gFunProcuraService(p.cboAmbiente.SelectedValue, "RS", p.cboVersao.SelectedValue, "NfeRecepcao")
+                   uf = If(CStr(p.cboEstado.SelectedValue) = "RS", "SP", "RS")
+                   p.cboEstado.SelectedValue = uf
+                   esperado = ValvoRio.gFunProcuraService(p.cboAmbiente.SelectedValue, uf, p.cboVersao.SelectedValue, "NfeRecepcao")
                    Assert.Equal(esperado, p.txtNfeRecepcao.Text)
                    p.txtNfeConsulta.Text = "http://127.0.0.1:8765/NfeConsulta2.asmx"
                    p.cmdOK.PerformClick()
                End Sub)
         Assert.StartsWith("https://", esperado)
         Assert.Equal(esperado, ValvoRio.gFunPegaRegistro("NfeRecepcao", "", 1))
-        Assert.Equal("RS", ValvoRio.gFunPegaRegistro("UF", "", 1))
+        Assert.Equal(uf, ValvoRio.gFunPegaRegistro("UF", "", 1))
         Assert.Equal("http://127.0.0.1:8765/NfeConsulta2.asmx", ValvoRio.gFunPegaRegistro("NfeConsulta", "", 1))
     End Sub
 End Class
