@@ -31,6 +31,7 @@ Partial Public Class modEnvia
                                    Optional ByVal vSeqEmp As Integer = 1) As Boolean
     ' Every early Exit Function before the success branch leaves this False in place.
     gFunCancelaNFE = False
+    gnSeqEmp = vSeqEmp
 
     Dim Cabecalho As String
     Dim MsgXml As String

@@ -147,6 +147,7 @@ Partial Public Class modEnvia
             sArquivo = Dir()
 
         Loop
+        gFunAcertaNFENivetec = True
 
 
     End Function

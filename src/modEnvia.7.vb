@@ -126,13 +126,13 @@ Partial Public Class modEnvia
 
         'Coloca o Path correto
         sURLRecepcaoEvento = gFunProcuraService(mnTipAmb, gFunPegaRegistro("UF", "SP", 1), mnVersao, "RecepcaoEvento")
-        sURLRecepcaoEvento_SCAN = gFunProcuraService(mnTipAmb, "SCAN", mnVersao, "RecepcaoEvento_SCAN")
+        sURLRecepcaoEvento_SCAN = gFunProcuraService(mnTipAmb, "SCAN", mnVersao, "RecepcaoEvento")
         ' The registry value overrides the default URL looked up for the configured UF and
         ' environment.
         If vTipEve = "1" Then
             gURL_RecepcaoEvento = gFunPegaRegistro("RecepcaoEvento", sURLRecepcaoEvento, 1)
         ElseIf vTipEve = "3" Then
-            gURL_RecepcaoEvento = gFunPegaRegistro("RecepcaoEvento_SCAN", sURLRecepcaoEvento, 1)
+            gURL_RecepcaoEvento = gFunPegaRegistro("RecepcaoEvento_SCAN", sURLRecepcaoEvento_SCAN, 1)
         End If
 
         sSQL = ""
@@ -450,10 +450,8 @@ Partial Public Class modEnvia
                                xProtRec = "136" Or
                                xProtRec = "155" Then
                                 ' The first nProt and dhRegEvento in the response are taken.
-                                ' dhRegEvento is stored as "yyyyMMdd hh:mm.ss", so 09:05:09
-                                ' becomes "09:05.09".
                                 xnProt = oRetorno.GetElementsByTagName("nProt").Item(0).InnerText
-                                Dim dhRegEvento As String = Format(DateValue(oRetorno.GetElementsByTagName("dhRegEvento").Item(0).InnerText), "yyyyMMdd") & " " & Format(TimeValue(oRetorno.GetElementsByTagName("dhRegEvento").Item(0).InnerText), "hh:mm.ss")
+                                Dim dhRegEvento As String = Format(DateValue(oRetorno.GetElementsByTagName("dhRegEvento").Item(0).InnerText), "yyyyMMdd") & " " & Format(TimeValue(oRetorno.GetElementsByTagName("dhRegEvento").Item(0).InnerText), "HH:mm:ss")
 
                                 sSQL = ""
                                 sSQL = sSQL & "UPDATE "

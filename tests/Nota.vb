@@ -41,6 +41,21 @@ Public Module Nota
         End Using
     End Function
 
+    ''' <summary>Runs a job of modEnvia on an STA thread, answering its questions with vSim.</summary>
+    Public Function Roda(ByVal vJob As Func(Of ValvoRio.modEnvia, Boolean), Optional ByVal vSim As Boolean = True) As Boolean
+        Dim ok As Boolean
+        RunSta(Sub() ok = vJob(New ValvoRio.modEnvia()), Sub(f) Responde(f, vSim))
+        Return ok
+    End Function
+
+    ''' <summary>An invoice in a new database, authorized by the transmit job; returns its SeqReg.</summary>
+    Public Function Autorizada(ByVal vBanco As String, ByVal vNumero As Integer) As Integer
+        ServiceTests.Configura("2.00")
+        Dim seq = NotaNoBanco(vBanco, vNumero), msg As String = ""
+        Assert.True(Roda(Function(m) m.gFunTransmiteNFE(Servidor, vBanco, "sa", SenhaSa, seq, "1.0", "1", msg, False, 1)), msg)
+        Return seq
+    End Function
+
     ''' <summary>Answers a message box: Yes (or OK) when vSim, else No.</summary>
     Public Sub Responde(ByVal f As Form, ByVal vSim As Boolean)
         For Each b In f.Controls.OfType(Of Button)()

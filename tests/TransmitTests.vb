@@ -1,15 +1,15 @@
 Public Class TransmitTests
 
     Private Shared Function Transmite(ByVal vBanco As String, ByVal vSeqReg As Integer, ByRef vMsg As String) As Boolean
-        Dim ok As Boolean, msg As String = ""
-        RunSta(Sub() ok = New ValvoRio.modEnvia().gFunTransmiteNFE(Servidor, vBanco, "sa", SenhaSa, vSeqReg, "1.0", "1", msg, False, 1), Sub(f) Responde(f, True))
+        Dim msg As String = ""
+        Dim ok = Roda(Function(m) m.gFunTransmiteNFE(Servidor, vBanco, "sa", SenhaSa, vSeqReg, "1.0", "1", msg, False, 1))
         vMsg = msg
         Return ok
     End Function
 
-    Private Shared Function Consulta(ByVal vBanco As String, ByVal vSeqReg As Integer, ByRef vMsg As String) As Boolean
-        Dim ok As Boolean, msg As String = ""
-        RunSta(Sub() ok = New ValvoRio.modEnvia().gFunConsultaNFE(Servidor, vBanco, "sa", SenhaSa, vSeqReg, "1.0", "1", msg, 1), Sub(f) Responde(f, True))
+    Public Shared Function Consulta(ByVal vBanco As String, ByVal vSeqReg As Integer, ByRef vMsg As String) As Boolean
+        Dim msg As String = ""
+        Dim ok = Roda(Function(m) m.gFunConsultaNFE(Servidor, vBanco, "sa", SenhaSa, vSeqReg, "1.0", "1", msg, 1))
         vMsg = msg
         Return ok
     End Function
