@@ -446,7 +446,7 @@ Public Class frmImportaXML
                         ' it the same way before its update.
                         vChaAce = Mid(vChaAce, 3)
                         vNodeTmp = vXmlDoc.GetElementsByTagName("emit").Item(0)
-                        If vCNPJEmiXML = gFunRetText(vNodeTmp, "CNPJ") Then
+                        If vCNPJEmiXML = Mid(vChaAce, 7, 14) Then
 
                             vSQL = ""
                             vSQL &= "SELECT "
@@ -471,7 +471,7 @@ Public Class frmImportaXML
                                 vResp = 9
                             End If
 
-                            vNodeTmp = vXmlDoc.GetElementsByTagName("ide").Item(0)
+                            vNodeTmp = vXmlDoc.GetElementsByTagName("infCanc").Item(0)
                             vTipoAmbXML = Val(gFunRetText(vNodeTmp, "tpAmb"))
 
                             ' Cancellation rows reuse the invoice columns: the key goes in the
@@ -961,15 +961,15 @@ Public Class frmImportaXML
                         vSQLCampos &= "SeqLojDest = 1 ;" & Chr(0)
                         If gFunRetText(vNode, "dhCont") <> "" Then
                             vSQLCampos &= "ContxJust = '" & gFunTrataAspa(gFunRetText(vNode, "xJust")) & "' ;" & Chr(0)
-                            vSQLCampos &= "ContdhCont = '" & Format(DateValue(gFunRetText(vNode, "dhCont")), "yyyyMMdd") & " " & Format(TimeValue(gFunRetText(vNode, "dhCont")), "HH:mm.ss") & "' ;" & Chr(0)
+                            vSQLCampos &= "ContdhCont = '" & Format(DateValue(gFunRetText(vNode, "dhCont")), "yyyyMMdd") & " " & Format(TimeValue(gFunRetText(vNode, "dhCont")), "HH:mm:ss") & "' ;" & Chr(0)
                         End If
                         ' FlaRetira is 1 only when there is no entrega and there is a retirada.
                         ' The delivery-point columns below come from whichever was found, entrega
                         ' first.
-                        vNode = vXMLDoc.GetElementsByTagName("dest").Item(0)
+                        vNode = vXMLDoc.GetElementsByTagName("infNFe").Item(0)
                         vNode = gFunRetXML(vNode, "entrega")
                         If vNode Is Nothing Then
-                            vNode = vXMLDoc.GetElementsByTagName("dest").Item(0)
+                            vNode = vXMLDoc.GetElementsByTagName("infNFe").Item(0)
                             vNode = gFunRetXML(vNode, "retirada")
                             If vNode Is Nothing Then
                                 vSQLCampos &= "FlaRetira = 0 ;" & Chr(0)
@@ -1026,7 +1026,7 @@ Public Class frmImportaXML
                         If Not vNode Is Nothing Then
                             vSQLCampos &= "FreCGCCPF = '" & gFunTrataAspa(gFunRetText(vNode, "CNPJ")) & "' ;" & Chr(0)
                             vSQLCampos &= "FreNom = '" & gFunTrataAspa(Mid(gFunRetText(vNode, "xNome"), 1, 50)) & "' ;" & Chr(0)
-                            vSQLCampos &= "FreIE = '" & gFunTrataAspa(gFunRetText(vNode, "FreIE")) & "' ;" & Chr(0)
+                            vSQLCampos &= "FreIE = '" & gFunTrataAspa(gFunRetText(vNode, "IE")) & "' ;" & Chr(0)
                             vSQLCampos &= "FreRazSoc = '" & gFunTrataAspa(gFunRetText(vNode, "xNome")) & "' ;" & Chr(0)
                             vSQLCampos &= "FreEndNom = '" & gFunTrataAspa(Mid(gFunRetText(vNode, "xEnder"), 1, 40)) & "' ;" & Chr(0)
                             vSQLCampos &= "FreEndMun = '" & gFunTrataAspa(gFunRetText(vNode, "xMun")) & "' ;" & Chr(0)
@@ -1063,7 +1063,7 @@ Public Class frmImportaXML
                         vSQLCampos &= "MotivoNFE = '" & gFunTrataAspa(gFunRetText(vNode, "cStat") & "-" & gFunRetText(vNode, "xMotivo")) & "' ;" & Chr(0)
                         vSQLCampos &= "vnProt = '" & gFunTrataAspa(gFunRetText(vNode, "nProt")) & "' ;" & Chr(0)
                         vSQLCampos &= "digVal = '" & gFunTrataAspa(gFunRetText(vNode, "digVal")) & "' ;" & Chr(0)
-                        vSQLCampos &= "dhRecbto = '" & Format(DateValue(gFunRetText(vNode, "dhRecbto")), "yyyyMMdd") & " " & Format(TimeValue(gFunRetText(vNode, "dhRecbto")), "HH:mm.ss") & "' ;" & Chr(0)
+                        vSQLCampos &= "dhRecbto = '" & Format(DateValue(gFunRetText(vNode, "dhRecbto")), "yyyyMMdd") & " " & Format(TimeValue(gFunRetText(vNode, "dhRecbto")), "HH:mm:ss") & "' ;" & Chr(0)
                         vSQLCampos &= "versaoXML = '" & gFunTrataAspa(vVerXML) & "' ;" & Chr(0)
 
                         vSQLCampos &= "DtaEdt = getdate() ;" & Chr(0)
@@ -1426,10 +1426,10 @@ Public Class frmImportaXML
                                     vSQLCampos &= "Descricao = '" & gFunTrataAspa(gFunRetText(vNode, "xProd")) & "' ;" & Chr(0)
 
                                     vSQLCampos &= "ClasFis = @ClaFis ;" & Chr(0)
-                                    vSQLCampos &= "VlrDesconto = " & Str(Val(gFunRetText(vNode, "VlrDesconto"))) & " ;" & Chr(0)
-                                    vSQLCampos &= "VlrFrete = " & Str(Val(gFunRetText(vNode, "VlrFrete"))) & " ;" & Chr(0)
-                                    vSQLCampos &= "VlrSeguro = " & Str(Val(gFunRetText(vNode, "VlrSeguro"))) & " ;" & Chr(0)
-                                    vSQLCampos &= "VlrOutro = " & Str(Val(gFunRetText(vNode, "VlrOutro"))) & " ;" & Chr(0)
+                                    vSQLCampos &= "VlrDesconto = " & Str(Val(gFunRetText(vNode, "vDesc"))) & " ;" & Chr(0)
+                                    vSQLCampos &= "VlrFrete = " & Str(Val(gFunRetText(vNode, "vFrete"))) & " ;" & Chr(0)
+                                    vSQLCampos &= "VlrSeguro = " & Str(Val(gFunRetText(vNode, "vSeg"))) & " ;" & Chr(0)
+                                    vSQLCampos &= "VlrOutro = " & Str(Val(gFunRetText(vNode, "vOutro"))) & " ;" & Chr(0)
                                     vSQLCampos &= "CodCfo = '" & gFunTrataAspa(vCFOP) & "' ;" & Chr(0)
                                     ' indTot 1, or no indTot at all, gives FlaNaoTot 0; any other
                                     ' value gives 1.
@@ -1482,7 +1482,7 @@ Public Class frmImportaXML
                                         vNodeAdi = gFunRetXML(vNodeImposto, "adi")
                                         vSQLCampos = vSQLCampos & "ImpNumAdi = '" & gFunTrataAspa(gFunRetText(vNodeAdi, "nAdicao")) & "' ;" & Chr(0)
                                         vSQLCampos = vSQLCampos & "ImpNumSeq = '" & gFunTrataAspa(gFunRetText(vNodeAdi, "nSeqAdic")) & "' ;" & Chr(0)
-                                        vSQLCampos = vSQLCampos & "ImpDesDI = " & Str(Val(gFunRetText(vNodeAdi, "ImpDesDI"))) & " ;" & Chr(0)
+                                        vSQLCampos = vSQLCampos & "ImpDesDI = " & Str(Val(gFunRetText(vNodeAdi, "vDescDI"))) & " ;" & Chr(0)
                                         vSQLCampos = vSQLCampos & "ImpCodFab = '" & gFunTrataAspa(gFunRetText(vNodeAdi, "cFabricante")) & "' ;" & Chr(0)
                                     End If
 

@@ -19,10 +19,10 @@ Public Module Nota
     End Sub
 
     ''' <summary>A new database holding company 1 (SP) and invoice number vNumero with two items; returns its SeqReg.</summary>
-    Public Function NotaNoBanco(ByVal vBanco As String, Optional ByVal vNumero As Integer = 123) As Integer
+    Public Function NotaNoBanco(ByVal vBanco As String, Optional ByVal vNumero As Integer = 123, Optional ByVal vCNPJ As String = CNPJ) As Integer
         NovoBanco(vBanco)
         Using cn = Conecta(vBanco)
-            Insere(cn, "SysEmpresa", "CodEmp", "0001", "SeqGrp", 1, "NomEmp", "Empresa", "RazSoc", "EMPRESA TESTE LTDA", "DocCGC", CNPJ, "DocIES", "111222333444",
+            Insere(cn, "SysEmpresa", "CodEmp", "0001", "SeqGrp", 1, "NomEmp", "Empresa", "RazSoc", "EMPRESA TESTE LTDA", "DocCGC", vCNPJ, "DocIES", "111222333444",
                    "EndNom", "RUA DAS FLORES", "EndNum", "10", "EndBai", "CENTRO", "EndCid", "SAO PAULO", "EndUFE", "SP", "EndCEP", "01001000", "NumTelEmp", "1133334444")
             Insere(cn, "StCliente", "CodCgcCpf", "98765432000198", "NomCli", "CLIENTE EXEMPLO", "RazSoc", "CLIENTE EXEMPLO SA", "CodReg", "555666777888",
                    "EndNom", "AV BRASIL", "EndNum", "500", "EndBai", "JARDIM", "EndCid", "CAMPINAS", "EndUF", "SP", "EndCEP", "13010000", "NumTel", "1932221111")
@@ -49,9 +49,9 @@ Public Module Nota
     End Function
 
     ''' <summary>An invoice in a new database, authorized by the transmit job; returns its SeqReg.</summary>
-    Public Function Autorizada(ByVal vBanco As String, ByVal vNumero As Integer) As Integer
+    Public Function Autorizada(ByVal vBanco As String, ByVal vNumero As Integer, Optional ByVal vCNPJ As String = CNPJ) As Integer
         ServiceTests.Configura("2.00")
-        Dim seq = NotaNoBanco(vBanco, vNumero), msg As String = ""
+        Dim seq = NotaNoBanco(vBanco, vNumero, vCNPJ), msg As String = ""
         Assert.True(Roda(Function(m) m.gFunTransmiteNFE(Servidor, vBanco, "sa", SenhaSa, seq, "1.0", "1", msg, False, 1)), msg)
         Return seq
     End Function

@@ -317,7 +317,8 @@ Public Class Engine
         Select Case True
             Case TypeOf n Is BinaryExpression
                 Return DirectCast(n, BinaryExpression).BinaryExpressionType = BinaryExpressionType.Add
-            Case TypeOf n Is FunctionCall, TypeOf n Is ConvertCall, TypeOf n Is CastCall, TypeOf n Is SelectSetVariable
+            Case TypeOf n Is FunctionCall, TypeOf n Is ConvertCall, TypeOf n Is CastCall, TypeOf n Is SelectSetVariable,
+                 TypeOf n Is LeftFunctionCall, TypeOf n Is RightFunctionCall
                 Return True
             Case TypeOf n Is SchemaObjectName
                 Return DirectCast(n, SchemaObjectName).SchemaIdentifier IsNot Nothing
@@ -356,6 +357,8 @@ Public Class Engine
             sb.Append(f.ScriptTokenStream(i).Text)
             i += 1
         End While
+        ' ScriptDom starts an EXISTS predicate that heads a WHILE at its "(".
+        If TypeOf f Is ExistsPredicate AndAlso f.ScriptTokenStream(f.FirstTokenIndex).TokenType <> TSqlTokenType.Exists Then sb.Insert(0, "EXISTS ")
         Return sb.ToString()
     End Function
 
@@ -374,6 +377,10 @@ Public Class Engine
                 Return Texto(DirectCast(n, SchemaObjectName).BaseIdentifier)
             Case TypeOf n Is StringLiteral
                 Return "'" & DirectCast(n, StringLiteral).Value.Replace("'", "''") & "'"
+            Case TypeOf n Is LeftFunctionCall
+                Return "tsql_left(" & String.Join(", ", DirectCast(n, LeftFunctionCall).Parameters.Select(Function(p) Render(p))) & ")"
+            Case TypeOf n Is RightFunctionCall
+                Return "tsql_right(" & String.Join(", ", DirectCast(n, RightFunctionCall).Parameters.Select(Function(p) Render(p))) & ")"
         End Select
         Dim f = DirectCast(n, FunctionCall)
         Dim args = f.Parameters.Select(Function(p) Render(p)).ToList()

@@ -1,0 +1,70 @@
+Public Class ImportTests
+
+    Private Shared Function Chave(ByVal vBanco As String) As String
+        Using cn = Conecta(vBanco)
+            Return CStr(Executa(cn, "SELECT ChaveAcesso FROM StMovNotaVda"))
+        End Using
+    End Function
+
+    ''' <summary>Opens the import dialog on vPasta, presses "Importa na Base" and returns the rejected files' statuses.</summary>
+    Private Shared Function Importa(ByVal vPasta As String) As List(Of String)
+        Dim rejeitados As New List(Of String), importou = False
+        RunSta(Sub() Call New ValvoRio.modEnvia().mSubImportaNFe(Servidor, "dbimp", "sa", SenhaSa, Path.GetFullPath(vPasta)),
+               Sub(f)
+                   Dim d = TryCast(f, ValvoRio.frmImportaXML)
+                   If d Is Nothing Then
+                       Responde(f, True)
+                   ElseIf Not importou Then
+                       importou = True
+                       For Each i As ListViewItem In d.lstArquivosInv.Items
+                           rejeitados.Add(i.Text & ": " & i.SubItems(1).Text)
+                       Next
+                       ' clicked from the message loop, so that the timer goes on answering its message boxes
+                       d.BeginInvoke(New Action(AddressOf d.cmdImpArq.PerformClick))
+                   Else
+                       d.Button1.PerformClick()
+                   End If
+               End Sub)
+        Return rejeitados
+    End Function
+
+    <Fact>
+    Public Sub ImportWritesTheInvoicesTheCancellationAndRefusesAnotherCompany()
+        Dim s1 = Autorizada("dbsrc1", 301), s2 = Autorizada("dbsrc2", 302), s3 = Autorizada("dbsrc3", 303, "11222333000181")
+        Dim msg As String = ""
+        Assert.True(Roda(Function(m) m.gFunCancelaNFE(Servidor, "dbsrc2", "sa", SenhaSa, s2, "1.0", "1", "Cancelamento por erro de digitacao", msg, 1)), msg)
+        Dim k1 = Chave("dbsrc1"), k2 = Chave("dbsrc2"), k3 = Chave("dbsrc3")
+        If Directory.Exists("imp") Then Directory.Delete("imp", True)
+        Directory.CreateDirectory("imp")
+        For Each k In {k1, k2, k3}
+            File.Copy("nfe/Autorizados/" & k & "-nfe.xml", "imp/" & k & "-nfe.xml")
+        Next
+        File.Copy("nfe/Autorizados/" & k2 & "-procCancNFe.xml", "imp/" & k2 & "-procCancNFe.xml")
+        NovoBanco("dbimp")
+        Using cn = Conecta("dbimp")
+            Insere(cn, "SysEmpresa", "CodEmp", "0001", "SeqGrp", 1, "NomEmp", "Empresa", "DocCGC", CNPJ, "EndUFE", "SP")
+        End Using
+
+        Dim rejeitados = Importa("imp")
+        Assert.Contains(k3 & "-nfe.xml: CNPJ Divergente do CNPJ do Emissor", rejeitados)
+        Using cn = Conecta("dbimp")
+            Assert.Equal(2, Executa(cn, "SELECT COUNT(*) FROM StMovNotaVda"))
+            Assert.Equal(1, Executa(cn, "SELECT FlaCanc FROM StMovNotaVda WHERE ChaveAcesso = '" & k2 & "'"))
+            Assert.Equal(0, Executa(cn, "SELECT COUNT(*) FROM StMovNotaVda WHERE ChaveAcesso = '" & k3 & "'"))
+            Assert.Equal("000301", Executa(cn, "SELECT CodNot FROM StMovNotaVda WHERE ChaveAcesso = '" & k1 & "'"))
+            Assert.Equal(99, Executa(cn, "SELECT StatusNFE FROM StMovNotaVda WHERE ChaveAcesso = '" & k1 & "'"))
+            Assert.Equal(1, Executa(cn, "SELECT COUNT(*) FROM StCliente"))
+            Assert.Equal(2, Executa(cn, "SELECT COUNT(*) FROM StCadPro"))
+            Assert.Equal(4, Executa(cn, "SELECT COUNT(*) FROM StMovItemVda"))
+            Assert.Equal(3050D, CDec(Executa(cn, "SELECT VlrTotal FROM StMovNotaVda WHERE ChaveAcesso = '" & k1 & "'")))
+            Assert.Contains("<retCancNFe", CStr(Executa(cn, "SELECT ArqNFeCan FROM StMovNotaVdaNFe WHERE ArqNFeCan IS NOT NULL")))
+        End Using
+
+        ' the same files again add no invoice
+        Importa("imp")
+        Using cn = Conecta("dbimp")
+            Assert.Equal(2, Executa(cn, "SELECT COUNT(*) FROM StMovNotaVda"))
+            Assert.Equal(4, Executa(cn, "SELECT COUNT(*) FROM StMovItemVda"))
+        End Using
+    End Sub
+End Class
