@@ -39,7 +39,7 @@ CREATE TABLE StMovNotaVdaEvento (SeqReg int IDENTITY(1,1) PRIMARY KEY, SeqRegNFe
   xMotivo varchar(255), FlaOK int)
 CREATE TABLE StMovItemVda (TipMov char(4), SeqEmp int, CodLoj int, CodMov int, CodMat char(10), CodVar varchar(3), CodMovSeq int, CodMatSeq int,
   CodSeqInc int, SeqOrdDoc int, SeqAlt int, Qtde decimal(18,4), VlrUnit decimal(18,4), VlrSemDesc decimal(18,4), VlrTabela decimal(18,4),
-  VlrTotal decimal(18,2), Descricao varchar(120), ClasFis char(2), VlrDesconto decimal(18,2), VlrFrete decimal(18,2), VlrSeguro decimal(18,2),
+  VlrTotal decimal(18,2), Descricao varchar(120), UN varchar(6), ClasFis char(2), VlrDesconto decimal(18,2), VlrFrete decimal(18,2), VlrSeguro decimal(18,2),
   VlrOutro decimal(18,2), CodCfo varchar(6), FlaNaoTot int, ImpNumAdi varchar(3), ImpNumSeq varchar(3), ImpCodFab varchar(60), ImpDesDI decimal(18,2),
   SitTrib varchar(4), VlrBase decimal(18,2), PerICMS decimal(18,2), VlrICMS decimal(18,2), VlrMVA decimal(18,2), AliICMSST decimal(18,2),
   VlrBaseSubCpa decimal(18,2), VlrICMSSubCpa decimal(18,2), VlrBaseSub decimal(18,2), VlrIcmsSub decimal(18,2), AliICMSCreSN decimal(18,2),

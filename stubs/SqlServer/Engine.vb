@@ -104,6 +104,9 @@ Public Class Engine
         Catch ex As TsqlException
             saida.Add(New Resultado With {.ErroNumero = ex.Numero, .ErroTexto = ex.Message})
         End Try
+        For Each r In saida.Where(Function(x) x.ErroTexto IsNot Nothing)
+            Console.Error.WriteLine("Msg " & r.ErroNumero & ": " & r.ErroTexto & vbLf & "   in: " & vSql.Trim())
+        Next
         Return saida
     End Function
 
