@@ -2,6 +2,8 @@
 ' job's Yes/No questions.
 Public Module Nota
     Public Const CNPJ As String = "12345678000195"
+    ''' <summary>The texts of the message boxes answered by Responde.</summary>
+    Public Mensagens As New List(Of String)
 
     ''' <summary>INSERT INTO vTabela with the column/value pairs as parameters.</summary>
     Public Sub Insere(ByVal cn As SqlConnection, ByVal vTabela As String, ByVal ParamArray vPares() As Object)
@@ -58,6 +60,11 @@ Public Module Nota
 
     ''' <summary>Answers a message box: Yes (or OK) when vSim, else No.</summary>
     Public Sub Responde(ByVal f As Form, ByVal vSim As Boolean)
+        Dim texto = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        If texto IsNot Nothing AndAlso f.Tag Is Nothing Then
+            f.Tag = "lida"
+            Mensagens.Add(CStr(texto.GetValue(f)))
+        End If
         For Each b In f.Controls.OfType(Of Button)()
             Dim t = b.Text.Replace("&", "")
             If t = If(vSim, "Yes", "No") OrElse t = "OK" Then
