@@ -235,7 +235,7 @@ Public Class frmParametro
         End If
         vArq = vArq & ".JPG"
         If Dir(vDir & "\" & vArq) <> "" Then
-            picLogo.Load(vDir & "\" & vArq)
+            picLogo.Load(Path.Combine(vDir, vArq))
         End If
 
         'Combo tipo de parametro
@@ -427,7 +427,7 @@ Public Class frmParametro
             End If
             ' The bytes are copied as they are, so a GIF or BMP is saved under the .JPG name.
             File.Copy(OpenFileDialog1.FileName, vDir & "\" & vArq)
-            picLogo.Load(vDir & "\" & vArq)
+            picLogo.Load(Path.Combine(vDir, vArq))
         End If
     End Sub
 

@@ -264,7 +264,7 @@ Module modPrint
 
         ' Dir returns "" when the file is absent, and then nothing is drawn.
         If VB.Dir(vPath & "\" & vArquivo, FileAttribute.Normal).ToString <> "" Then 'se existir a imagem no diretorio de instalação do app NET
-            vPicLogo.Load(vPath & "\" & vArquivo) 'carrega a imagem na Picture box
+            vPicLogo.Load(System.IO.Path.Combine(vPath, vArquivo)) 'carrega a imagem na Picture box
             mSubConvBitmap(vPicLogo) 'converte imagem jpg em bitmap
             vPicLogo.SizeMode = PictureBoxSizeMode.AutoSize 'define o tamanho da imagem ao tamanho real
             ' The sizes are read after the bitmap conversion and AutoSize. If vMaxHeight and

@@ -41,4 +41,54 @@ Public Class PrintTests
         Assert.Contains(Format(3050, "#,##0.00"), texto)
         Assert.Contains(Mid(ch, 1, 4) & " " & Mid(ch, 5, 4), texto)
     End Sub
+
+    <Fact>
+    Public Sub PdfPrinterGetsASecondCopyWithTheLogo()
+        Dim seq = Autorizada("dbprt2", 403)
+        ValvoRio.gFunGravaRegistro("PrintPreview", "0", 1)
+        ValvoRio.gFunGravaRegistro("FlaPrintPDF", "1", 1)
+        ValvoRio.gFunGravaRegistro("PrintPDFName", "PDF", 1)
+        Using logo As New Drawing.Bitmap(120, 60)
+            Drawing.Graphics.FromImage(logo).FillEllipse(Drawing.Brushes.Blue, 0, 0, 120, 60)
+            logo.Save("LogoImp.JPG", Drawing.Imaging.ImageFormat.Jpeg)
+        End Using
+        Directory.CreateDirectory(PastaPdf)
+        Dim antes = Directory.GetFiles(PastaPdf, "*.pdf")
+        Try
+            Roda(Function(m)
+                     m.gSubPrintDanfe(Servidor, "dbprt2", "sa", SenhaSa, seq, False, 1)
+                     Return True
+                 End Function)
+            Assert.Contains("CLIENTE EXEMPLO SA", TextoPdf(PastaPdf, antes))
+            For i = 1 To 50
+                If Directory.GetFiles(PastaPdf, "*.pdf").Except(antes).Count() = 2 Then Exit For
+                Threading.Thread.Sleep(200)
+            Next
+            Dim novos = Directory.GetFiles(PastaPdf, "*.pdf").Except(antes).ToList()
+            Assert.Equal(2, novos.Count)
+            Dim p = Process.Start(New ProcessStartInfo("pdfimages", "-list """ & novos(0) & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim imagens = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Assert.Matches("image\s+120\s+60\s", imagens)
+        Finally
+            File.Delete("LogoImp.JPG")
+            ValvoRio.gFunGravaRegistro("FlaPrintPDF", "0", 1)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PreviewShowsTheDanfe()
+        Dim seq = Autorizada("dbprev", 404)
+        ValvoRio.gFunGravaRegistro("PrintPreview", "1", 1)
+        ValvoRio.gFunGravaRegistro("FlaPrintPDF", "0", 1)
+        Dim paginas = 0
+        RunSta(Sub() Call New ValvoRio.modEnvia().gSubPrintDanfe(Servidor, "dbprev", "sa", SenhaSa, seq, False, 1),
+               Sub(f)
+                   Dim pv = TryCast(f, PrintPreviewDialog)
+                   If pv Is Nothing Then Exit Sub
+                   paginas = pv.PrintPreviewControl.Rows * pv.PrintPreviewControl.Columns
+                   pv.Close()
+               End Sub)
+        Assert.Equal(1, paginas)
+    End Sub
 End Class
