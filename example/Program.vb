@@ -41,6 +41,22 @@ Module Program
                 o.mSubEnviaEmail(a(1), a(2), a(3), a(4), a(5), a(6), Arg(a, 7, 1))
             Case "emailcce" ' emails server db login pwd seqRegEvento [seqEmp]
                 ok = o.mSubEnviaEmailCCe(a(1), a(2), a(3), a(4), a(5), a(6), Arg(a, 7, 1))
+            Case "install" ' targ: the setup's custom action, run as the setup program runs it
+                Dim estado As New Collections.Hashtable
+                For Each t In GetType(ValvoRio.modEnvia).Assembly.GetTypes()
+                    Dim r = CType(Attribute.GetCustomAttribute(t, GetType(ComponentModel.RunInstallerAttribute)), ComponentModel.RunInstallerAttribute)
+                    If r Is Nothing OrElse Not r.RunInstaller Then Continue For
+                    Dim inst As Configuration.Install.Installer = Activator.CreateInstance(t)
+                    inst.Context = New Configuration.Install.InstallContext(Nothing, {"/targ=" & a(1)})
+                    Try
+                        inst.Install(estado)
+                        inst.Commit(estado)
+                    Catch ex As Exception
+                        inst.Rollback(estado)
+                        ok = False
+                        msg = ex.Message
+                    End Try
+                Next
             Case Else
                 Console.WriteLine("unknown verb " & a(0))
                 Return 2
