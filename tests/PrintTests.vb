@@ -1,5 +1,5 @@
 Public Class PrintTests
-    Private Shared ReadOnly PastaPdf As String = Path.Combine(Environment.GetEnvironmentVariable("HOME"), "PDF")
+    Private Shared ReadOnly PastaPdf As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
 
     Private Shared Function Chave(ByVal vBanco As String) As String
         Using cn = Conecta(vBanco)
