@@ -738,10 +738,10 @@ Public Class frmImportaXML
         Select Case e.Severity
             Case Xml.Schema.XmlSeverityType.Error
                 mbErrCen = True
-                msErroStrCen = "Error: {0}" & e.Message
+                msErroStrCen = "Error: " & e.Message
             Case Xml.Schema.XmlSeverityType.Warning
                 mbErrCen = True
-                msErroStrCen = "Warning {0}:" & e.Message
+                msErroStrCen = "Warning: " & e.Message
         End Select
     End Sub
 

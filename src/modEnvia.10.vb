@@ -1268,9 +1268,7 @@ Partial Public Class modEnvia
                         mpPct.X = mnLef + 12.32 * gCen2Pix()
                         gfunPrintTexto(msTex, mpPct, 320, fonte, Brushes.Black, "C", e, False)
 
-                        ' In this format, hh is the 12-hour hour and no AM/PM marker is
-                        ' printed.
-                        msTex = gFunMostra(RdoCab, "vnProt", "") + " " + Format(gFunMostra(RdoCab, "dhRecbto", ""), "dd/MM/yyyy hh:mm.ss")
+                        msTex = gFunMostra(RdoCab, "vnProt", "") + " " + Format(gFunMostra(RdoCab, "dhRecbto", ""), "dd/MM/yyyy HH:mm:ss")
 
                         mpPct.Y = mnTop + 6.9 * gCen2Pix()
                         mpPct.X = mnLef + 13.22 * gCen2Pix()
@@ -2610,12 +2608,12 @@ Partial Public Class modEnvia
                         fonte = New Font(msFonte, 8, FontStyle.Bold)
 
                         ' A null dhEvento prints the current time.
-                        msTex = "110110-" + Trim(gFunMostra(RdoCab, "nSeqEvento", 0)) + " - Carta de Correção - " + Format(gFunMostra(RdoCab, "dhEvento", Now), "dd/MM/yyyy hh:mm.ss")
+                        msTex = "110110-" + Trim(gFunMostra(RdoCab, "nSeqEvento", 0)) + " - Carta de Correção - " + Format(gFunMostra(RdoCab, "dhEvento", Now), "dd/MM/yyyy HH:mm:ss")
                         mpPct.Y = mnTop + 9.78 * gCen2Pix()
                         mpPct.X = mnLef + 0.28 * gCen2Pix()
                         gfunPrintTexto(msTex, mpPct, 8 * gCen2Pix(), fonte, Brushes.Black, "L", e, False)
 
-                        msTex = Trim(gFunMostra(RdoCab, "nProt", "")) + " - " + Format(gFunMostra(RdoCab, "dhRegEvento", ""), "dd/MM/yyyy hh:mm.ss") + " - " + gFunMostra(RdoCab, "xMotivo", "")
+                        msTex = Trim(gFunMostra(RdoCab, "nProt", "")) + " - " + Format(gFunMostra(RdoCab, "dhRegEvento", ""), "dd/MM/yyyy HH:mm:ss") + " - " + gFunMostra(RdoCab, "xMotivo", "")
                         mpPct.X = mnLef + 7.78 * gCen2Pix()
                         gfunPrintTexto(msTex, mpPct, 12 * gCen2Pix(), fonte, Brushes.Black, "C", e, False)
 

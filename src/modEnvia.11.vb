@@ -18,10 +18,10 @@ Partial Public Class modEnvia
         Select Case e.Severity
             Case XmlSeverityType.Error
                 mbErrCen = True
-                msErroStrCen = "Error: {0}" + e.Message
+                msErroStrCen = "Error: " + e.Message
             Case XmlSeverityType.Warning
                 mbErrCen = True
-                msErroStrCen = "Warning {0}:" + e.Message
+                msErroStrCen = "Warning: " + e.Message
         End Select
     End Sub
 
