@@ -56,7 +56,7 @@ Partial Public Class modEnvia
         oCmd.Connection = gDbSys
         oCmd.Parameters.AddWithValue("@SeqReg", vSeqReg)
         oCmd.CommandText = "SELECT A.*, B.DocCGC, B.DocIES, B.RazSoc AS EmpRazSoc, B.EndNom AS EmpEndNom, B.EndNum AS EmpEndNum, B.EndBai AS EmpEndBai, " & _
-                           "B.EndCid AS EmpEndCid, B.EndUFE, B.EndCEP AS EmpEndCEP, B.NumTelEmp, C.CodIBGE, D.CodCgcCpf, D.RazSoc AS CliRazSoc, D.CodReg, " & _
+                           "B.EndCid AS EmpEndCid, B.EndUFE AS EmpEndUF, B.EndCEP AS EmpEndCEP, B.NumTelEmp AS EmpNumTel, C.CodIBGE, D.CodCgcCpf, D.RazSoc AS CliRazSoc, D.CodReg, " & _
                            "D.Suframa, D.EndNom AS CliEndNom, D.EndNum AS CliEndNum, D.EndBai AS CliEndBai, D.EndCid AS CliEndCid, D.EndUF AS CliEndUF, " & _
                            "D.EndCEP AS CliEndCEP, D.NumTel AS CliNumTel " & _
                            "FROM StMovNotaVda A LEFT JOIN SysEmpresa B ON B.SeqReg = A.SeqEmp LEFT JOIN SysEstado C ON C.UF = B.EndUFE " & _
@@ -118,17 +118,7 @@ Partial Public Class modEnvia
         w.WriteStartElement("emit")
         w.WriteElementString("CNPJ", sCNPJ)
         w.WriteElementString("xNome", gFunRetHTML(gFunMostra(rs, "EmpRazSoc", "")))
-        w.WriteStartElement("enderEmit")
-        w.WriteElementString("xLgr", gFunRetHTML(gFunMostra(rs, "EmpEndNom", "")))
-        w.WriteElementString("nro", gFunMostra(rs, "EmpEndNum", ""))
-        w.WriteElementString("xBairro", gFunRetHTML(gFunMostra(rs, "EmpEndBai", "")))
-        w.WriteElementString("xMun", gFunRetHTML(gFunMostra(rs, "EmpEndCid", "")))
-        w.WriteElementString("UF", gFunMostra(rs, "EndUFE", ""))
-        w.WriteElementString("CEP", gFunRetornaNumero(gFunMostra(rs, "EmpEndCEP", "")))
-        w.WriteElementString("cPais", "1058")
-        w.WriteElementString("xPais", "BRASIL")
-        w.WriteElementString("fone", gFunRetornaNumero(gFunMostra(rs, "NumTelEmp", "")))
-        w.WriteEndElement()
+        mSubEnderecoXML(w, rs, "enderEmit", "Emp")
         w.WriteElementString("IE", gFunRetornaNumero(gFunMostra(rs, "DocIES", "")))
         w.WriteEndElement()
 
@@ -136,17 +126,7 @@ Partial Public Class modEnvia
         w.WriteStartElement("dest")
         w.WriteElementString(IIf(Len(sDoc) > 11, "CNPJ", "CPF"), sDoc)
         w.WriteElementString("xNome", gFunRetHTML(gFunMostra(rs, "CliRazSoc", "")))
-        w.WriteStartElement("enderDest")
-        w.WriteElementString("xLgr", gFunRetHTML(gFunMostra(rs, "CliEndNom", "")))
-        w.WriteElementString("nro", gFunMostra(rs, "CliEndNum", ""))
-        w.WriteElementString("xBairro", gFunRetHTML(gFunMostra(rs, "CliEndBai", "")))
-        w.WriteElementString("xMun", gFunRetHTML(gFunMostra(rs, "CliEndCid", "")))
-        w.WriteElementString("UF", gFunMostra(rs, "CliEndUF", ""))
-        w.WriteElementString("CEP", gFunRetornaNumero(gFunMostra(rs, "CliEndCEP", "")))
-        w.WriteElementString("cPais", "1058")
-        w.WriteElementString("xPais", "BRASIL")
-        w.WriteElementString("fone", gFunRetornaNumero(gFunMostra(rs, "CliNumTel", "")))
-        w.WriteEndElement()
+        mSubEnderecoXML(w, rs, "enderDest", "Cli")
         w.WriteElementString("IE", gFunRetornaNumero(gFunMostra(rs, "CodReg", "")))
         If gFunMostra(rs, "Suframa", "") <> "" Then w.WriteElementString("ISUF", gFunMostra(rs, "Suframa", ""))
         w.WriteEndElement()
@@ -399,6 +379,21 @@ Partial Public Class modEnvia
         Return True
 
     End Function
+
+    ''' <summary>The address element vTag from the columns whose names start with vPrefixo.</summary>
+    Private Sub mSubEnderecoXML(ByVal w As XmlTextWriter, ByVal rs As SqlDataReader, ByVal vTag As String, ByVal vPrefixo As String)
+        w.WriteStartElement(vTag)
+        w.WriteElementString("xLgr", gFunRetHTML(gFunMostra(rs, vPrefixo & "EndNom", "")))
+        w.WriteElementString("nro", gFunMostra(rs, vPrefixo & "EndNum", ""))
+        w.WriteElementString("xBairro", gFunRetHTML(gFunMostra(rs, vPrefixo & "EndBai", "")))
+        w.WriteElementString("xMun", gFunRetHTML(gFunMostra(rs, vPrefixo & "EndCid", "")))
+        w.WriteElementString("UF", gFunMostra(rs, vPrefixo & "EndUF", ""))
+        w.WriteElementString("CEP", gFunRetornaNumero(gFunMostra(rs, vPrefixo & "EndCEP", "")))
+        w.WriteElementString("cPais", "1058")
+        w.WriteElementString("xPais", "BRASIL")
+        w.WriteElementString("fone", gFunRetornaNumero(gFunMostra(rs, vPrefixo & "NumTel", "")))
+        w.WriteEndElement()
+    End Sub
 
     ''' <summary>A number as the NF-e writes it: "." as decimal separator, vCasas decimals.</summary>
     Private Function mFunValorXML(ByVal vValor As Object, ByVal vCasas As Integer) As String
