@@ -7,8 +7,8 @@ Public Class ImportTests
     End Function
 
     ''' <summary>Opens the import dialog on vPasta, presses "Importa na Base" and returns the rejected files' statuses.</summary>
-    Private Shared Function Importa(ByVal vPasta As String) As List(Of String)
-        Dim rejeitados As New List(Of String), importou = False
+    Private Shared Function Importa(ByVal vPasta As String, Optional ByRef vMarcadas As String = "") As List(Of String)
+        Dim rejeitados As New List(Of String), importou = False, marcadas = ""
         RunSta(Sub() Call New ValvoRio.modEnvia().mSubImportaNFe(Servidor, "dbimp", "sa", SenhaSa, Path.GetFullPath(vPasta)),
                Sub(f)
                    Dim d = TryCast(f, ValvoRio.frmImportaXML)
@@ -19,12 +19,18 @@ Public Class ImportTests
                        For Each i As ListViewItem In d.lstArquivosInv.Items
                            rejeitados.Add(i.Text & ": " & i.SubItems(1).Text)
                        Next
+                       ' "Marcar todas" off, then on again
+                       For Each estado In {False, True}
+                           d.chkCheckAll.Checked = estado
+                           marcadas &= d.lstArquivos.CheckedItems.Count & "/" & d.lstArquivos.Items.Count & " "
+                       Next
                        ' clicked from the message loop, so that the timer goes on answering its message boxes
                        d.BeginInvoke(New Action(AddressOf d.cmdImpArq.PerformClick))
                    Else
                        d.Button1.PerformClick()
                    End If
                End Sub)
+        vMarcadas = marcadas
         Return rejeitados
     End Function
 
@@ -45,7 +51,9 @@ Public Class ImportTests
             Insere(cn, "SysEmpresa", "CodEmp", "0001", "SeqGrp", 1, "NomEmp", "Empresa", "DocCGC", CNPJ, "EndUFE", "SP")
         End Using
 
-        Dim rejeitados = Importa("imp")
+        Dim marcadas As String = ""
+        Dim rejeitados = Importa("imp", marcadas)
+        Assert.Equal("0/3 3/3 ", marcadas)
         Assert.Contains(k3 & "-nfe.xml: CNPJ Divergente do CNPJ do Emissor", rejeitados)
         Using cn = Conecta("dbimp")
             Assert.Equal(2, Executa(cn, "SELECT COUNT(*) FROM StMovNotaVda"))
