@@ -91,4 +91,28 @@ Public Class PrintTests
                End Sub)
         Assert.Equal(1, paginas)
     End Sub
+
+    <Fact>
+    Public Sub DanfeOfAReturnNatureListsTheGroupedItems()
+        Dim seq = Autorizada("dbprtdev", 405)
+        Using cn = Conecta("dbprtdev")
+            Insere(cn, "SysNatOperacao", "CodCfo", "510201", "NomCfo", "DEVOLUCAO", "FlaComp", 2, "FlaImp", 1)
+            ' items that come from another movement are the ones listed grouped
+            Using cmd As New SqlCommand("UPDATE StMovItemVda SET CodMovSeq = @m", cn)
+                cmd.Parameters.AddWithValue("@m", 1)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        ValvoRio.gFunGravaRegistro("PrintPreview", "0", 1)
+        ValvoRio.gFunGravaRegistro("FlaPrintPDF", "0", 1)
+        Directory.CreateDirectory(PastaPdf)
+        Dim antes = Directory.GetFiles(PastaPdf, "*.pdf")
+        Roda(Function(m)
+                 m.gSubPrintDanfe(Servidor, "dbprtdev", "sa", SenhaSa, seq, False, 1)
+                 Return True
+             End Function)
+        Dim texto = TextoPdf(PastaPdf, antes)
+        Assert.Contains("NOTEBOOK", texto)
+        Assert.Contains("MOUSE", texto)
+    End Sub
 End Class
