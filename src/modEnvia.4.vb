@@ -602,7 +602,7 @@ Partial Public Class modEnvia
                     vMsgErro = cStat & "-" & xMotivo
                     vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)
 
-                    vProtocolo = retEnvio.GetElementsByTagName("nProt").Item(0).InnerText
+                    vProtocolo = retEnvio.GetElementsByTagName("nProt").Item(retEnvio.GetElementsByTagName("nProt").Count - 1).InnerText
 
                     sSqlString = ""
                     sSqlString = sSqlString & "UPDATE "

@@ -52,6 +52,8 @@ Public Class EventTests
             Assert.Equal("135", Executa(cn, "SELECT cStat FROM StMovNotaVdaEvento WHERE tpEvento = '110111'"))
             Assert.Equal(1, Executa(cn, "SELECT FlaOK FROM StMovNotaVdaEvento WHERE tpEvento = '110111'"))
             Assert.Equal(1, Executa(cn, "SELECT FlaCanc FROM StMovNotaVda"))
+            ' the consult stores the cancellation's protocol, not the authorization's
+            Assert.Equal(Executa(cn, "SELECT nProt FROM StMovNotaVdaEvento WHERE tpEvento = '110111'"), Executa(cn, "SELECT vnProtCanc FROM StMovNotaVda"))
         End Using
         Assert.True(File.Exists("nfe/Autorizados/" & Chave("dbeve") & "01-procEventoCancNFe.xml"))
     End Sub
