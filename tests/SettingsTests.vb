@@ -19,4 +19,12 @@ Public Class SettingsTests
         Assert.Equal(uf, ValvoRio.gFunPegaRegistro("UF", "", 1))
         Assert.Equal("http://127.0.0.1:8765/NfeConsulta2.asmx", ValvoRio.gFunPegaRegistro("NfeConsulta", "", 1))
     End Sub
+
+    <Fact>
+    Public Sub SettingsKeyAndFolderOfAUnixPath()
+        ' the settings key of a folder, as for C:\Home\X\Nfe
+        Assert.Equal("HomeXNfe", ValvoRio.gFunGetPath("/home/x/Nfe"))
+        ' the folder of the file picked in the import dialog
+        Assert.Equal("/tmp/imp", ValvoRio.gFunGetPathName("/tmp/imp/nota.xml"))
+    End Sub
 End Class
