@@ -23,7 +23,7 @@ Namespace AssinaXML
             oStore.Open(OpenFlags.ReadOnly)
             Try
                 For Each oCert As X509Certificate2 In oStore.Certificates
-                    If (Trim(vNome) = "" And oCert.HasPrivateKey) Or oCert.Subject = Trim(vNome) Then
+                    If (Trim(vNome) = "" AndAlso ChavePrivada(oCert) IsNot Nothing) OrElse oCert.Subject = Trim(vNome) Then
                         Return oCert
                     End If
                 Next
@@ -36,6 +36,37 @@ Namespace AssinaXML
                 vErro = "Certificado não encontrado: " & vNome
             End If
             Return Nothing
+        End Function
+
+        ''' <summary>
+        ''' The certificate's private key. Mono's X509Store hands out its certificates without it and
+        ''' keeps each one's key pair in a key container named after the SHA-256 hash (in hex) of the
+        ''' certificate's to-be-signed part; it is taken from there.
+        ''' </summary>
+        Friend Shared Function ChavePrivada(ByVal vCert As X509Certificate2) As AsymmetricAlgorithm
+            If vCert Is Nothing Then Return Nothing
+            If vCert.HasPrivateKey Then Return vCert.PrivateKey
+            Dim b() As Byte = vCert.RawData
+            Dim p As Integer = 1
+            If b(p) > &H80 Then p += b(p) And &H7F
+            p += 1
+            Dim ini As Integer = p, n As Integer = b(p + 1), q As Integer = p + 2
+            If n > &H80 Then
+                Dim k As Integer = n And &H7F
+                n = 0
+                For i As Integer = 1 To k
+                    n = n * 256 + b(q)
+                    q += 1
+                Next
+            End If
+            Dim tbs(q - ini + n - 1) As Byte
+            Array.Copy(b, ini, tbs, 0, tbs.Length)
+            Dim sNome As String = BitConverter.ToString(SHA256.Create().ComputeHash(tbs)).Replace("-", "")
+            Try
+                Return New RSACryptoServiceProvider(New CspParameters With {.KeyContainerName = sNome, .Flags = CspProviderFlags.UseExistingKey})
+            Catch ex As CryptographicException
+                Return Nothing
+            End Try
         End Function
     End Class
 
@@ -68,7 +99,7 @@ Namespace AssinaXML
                 oDoc.LoadXml(vXML)
                 Dim oNos As XmlNodeList = oDoc.GetElementsByTagName(vTag)
                 If oNos.Count = 0 Then Return 1
-                Dim oChave As AsymmetricAlgorithm = ChavePrivada(vCert)
+                Dim oChave As AsymmetricAlgorithm = Certificado.ChavePrivada(vCert)
                 If oChave Is Nothing Then Return 2
                 Dim oElem As XmlElement = oNos(0)
 
@@ -93,37 +124,6 @@ Namespace AssinaXML
             Catch ex As Exception
                 msXMLStringAssinado = ""
                 Return 3
-            End Try
-        End Function
-
-        ''' <summary>
-        ''' The certificate's private key. Mono's X509Store hands out its certificates without it and
-        ''' keeps each one's key pair in a key container named after the SHA-256 hash (in hex) of the
-        ''' certificate's to-be-signed part; it is taken from there.
-        ''' </summary>
-        Private Function ChavePrivada(ByVal vCert As X509Certificate2) As AsymmetricAlgorithm
-            If vCert Is Nothing Then Return Nothing
-            If vCert.HasPrivateKey Then Return vCert.PrivateKey
-            Dim b() As Byte = vCert.RawData
-            Dim p As Integer = 1
-            If b(p) > &H80 Then p += b(p) And &H7F
-            p += 1
-            Dim ini As Integer = p, n As Integer = b(p + 1), q As Integer = p + 2
-            If n > &H80 Then
-                Dim k As Integer = n And &H7F
-                n = 0
-                For i As Integer = 1 To k
-                    n = n * 256 + b(q)
-                    q += 1
-                Next
-            End If
-            Dim tbs(q - ini + n - 1) As Byte
-            Array.Copy(b, ini, tbs, 0, tbs.Length)
-            Dim sNome As String = BitConverter.ToString(SHA256.Create().ComputeHash(tbs)).Replace("-", "")
-            Try
-                Return New RSACryptoServiceProvider(New CspParameters With {.KeyContainerName = sNome, .Flags = CspProviderFlags.UseExistingKey})
-            Catch ex As CryptographicException
-                Return Nothing
             End Try
         End Function
     End Class
