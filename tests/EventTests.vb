@@ -1,12 +1,6 @@
 Public Class EventTests
     Private Const Motivo As String = "Cancelamento por erro de digitacao"
 
-    Private Shared Function Chave(ByVal vBanco As String) As String
-        Using cn = Conecta(vBanco)
-            Return CStr(Executa(cn, "SELECT ChaveAcesso FROM StMovNotaVda"))
-        End Using
-    End Function
-
     <Fact>
     Public Sub CancelStoresTheCancellationAndRefusesAnUnknownKey()
         Dim seq = Autorizada("dbcanc", 201), msg As String = ""

@@ -1,11 +1,5 @@
 Public Class ImportTests
 
-    Private Shared Function Chave(ByVal vBanco As String) As String
-        Using cn = Conecta(vBanco)
-            Return CStr(Executa(cn, "SELECT ChaveAcesso FROM StMovNotaVda"))
-        End Using
-    End Function
-
     ''' <summary>Opens the import dialog on vPasta, presses "Importa na Base" and returns the rejected files' statuses.</summary>
     Private Shared Function Importa(ByVal vPasta As String, Optional ByRef vMarcadas As String = "") As List(Of String)
         Dim rejeitados As New List(Of String), importou = False, marcadas = ""

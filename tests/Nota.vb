@@ -43,6 +43,13 @@ Public Module Nota
         End Using
     End Function
 
+    ''' <summary>The access key of the invoice in database vBanco.</summary>
+    Public Function Chave(ByVal vBanco As String) As String
+        Using cn = Conecta(vBanco)
+            Return CStr(Executa(cn, "SELECT ChaveAcesso FROM StMovNotaVda"))
+        End Using
+    End Function
+
     ''' <summary>Runs a job of modEnvia on an STA thread, answering its questions with vSim.</summary>
     Public Function Roda(ByVal vJob As Func(Of ValvoRio.modEnvia, Boolean), Optional ByVal vSim As Boolean = True) As Boolean
         Dim ok As Boolean

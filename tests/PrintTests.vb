@@ -1,12 +1,6 @@
 Public Class PrintTests
     Private Shared ReadOnly PastaPdf As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
 
-    Private Shared Function Chave(ByVal vBanco As String) As String
-        Using cn = Conecta(vBanco)
-            Return CStr(Executa(cn, "SELECT ChaveAcesso FROM StMovNotaVda"))
-        End Using
-    End Function
-
     ''' <summary>Waits for a new PDF in vPasta (cups-pdf writes ~/PDF) and returns its text.</summary>
     Public Shared Function TextoPdf(ByVal vPasta As String, ByVal vAntes As IEnumerable(Of String)) As String
         Dim vArquivo As String = Nothing
@@ -22,18 +16,23 @@ Public Class PrintTests
         Return t
     End Function
 
+    ''' <summary>Prints the DANFE of vSeqReg and returns the text of the PDF the printer queue writes.</summary>
+    Private Shared Function Imprime(ByVal vBanco As String, ByVal vSeqReg As Integer) As String
+        Directory.CreateDirectory(PastaPdf)
+        Dim antes = Directory.GetFiles(PastaPdf, "*.pdf")
+        Roda(Function(m)
+                 m.gSubPrintDanfe(Servidor, vBanco, "sa", SenhaSa, vSeqReg, False, 1)
+                 Return True
+             End Function)
+        Return TextoPdf(PastaPdf, antes)
+    End Function
+
     <Fact>
     Public Sub DanfeIsPrintedToTheDefaultPrinter()
         Dim seq = Autorizada("dbprt", 401)
         ValvoRio.gFunGravaRegistro("PrintPreview", "0", 1)
         ValvoRio.gFunGravaRegistro("FlaPrintPDF", "0", 1)
-        Directory.CreateDirectory(PastaPdf)
-        Dim antes = Directory.GetFiles(PastaPdf, "*.pdf")
-        Roda(Function(m)
-                 m.gSubPrintDanfe(Servidor, "dbprt", "sa", SenhaSa, seq, False, 1)
-                 Return True
-             End Function)
-        Dim texto = TextoPdf(PastaPdf, antes)
+        Dim texto = Imprime("dbprt", seq)
         Dim ch = Chave("dbprt")
         Assert.Contains("EMPRESA TESTE LTDA", texto)
         Assert.Contains("CLIENTE EXEMPLO SA", texto)
@@ -105,13 +104,7 @@ Public Class PrintTests
         End Using
         ValvoRio.gFunGravaRegistro("PrintPreview", "0", 1)
         ValvoRio.gFunGravaRegistro("FlaPrintPDF", "0", 1)
-        Directory.CreateDirectory(PastaPdf)
-        Dim antes = Directory.GetFiles(PastaPdf, "*.pdf")
-        Roda(Function(m)
-                 m.gSubPrintDanfe(Servidor, "dbprtdev", "sa", SenhaSa, seq, False, 1)
-                 Return True
-             End Function)
-        Dim texto = TextoPdf(PastaPdf, antes)
+        Dim texto = Imprime("dbprtdev", seq)
         Assert.Contains("NOTEBOOK", texto)
         Assert.Contains("MOUSE", texto)
     End Sub
