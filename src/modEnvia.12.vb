@@ -141,7 +141,6 @@ Partial Public Class modEnvia
         oCmd.Parameters.AddWithValue("@SeqEmp", oCab("SeqEmp"))
         oCmd.Parameters.AddWithValue("@CodLoj", oCab("CodLoj"))
         oCmd.Parameters.AddWithValue("@CodMov", oCab("CodMov"))
-        oCmd.Parameters.AddWithValue("@CodRec", "NF" & Format(vSeqReg, "00000000"))
         oCmd.CommandText = "SELECT I.*, P.CodInt, P.UN, F.CodClasExt FROM StMovItemVda I LEFT JOIN StCadPro P ON P.CodPrd = I.CodMat " & _
                            "LEFT JOIN SysClasFiscal F ON F.CodClas = I.ClasFis WHERE I.SeqEmp = @SeqEmp AND I.CodLoj = @CodLoj AND I.CodMov = @CodMov " & _
                            "AND (I.TipMov = 'VEND' OR I.TipMov = 'VDAF') ORDER BY I.SeqOrdDoc"
@@ -235,7 +234,14 @@ Partial Public Class modEnvia
         w.WriteEndElement()
         w.WriteEndElement()
 
-        oCmd.CommandText = "SELECT SeuNum, Data, Valor FROM FinOprRecCobr WHERE SeqEmp = @SeqEmp AND CodLoj = @CodLoj AND CodRec = @CodRec ORDER BY CodSeq"
+        ' The duplicates are those that the DANFE prints: the invoice's (or its order's) FinOprRecCobr rows and its StMovFatura rows
+        oCmd.CommandText = "SELECT C.SeuNum, C.Data, C.Valor FROM StMovNotaVda N " & _
+                           "LEFT JOIN StMovPedVenda P ON P.SeqEmp = N.SeqEmpOrc AND P.CodLoj = N.CodLojOrc AND P.CodMov = N.CodMovOrc " & _
+                           "LEFT JOIN FinOprRecCobr C ON C.SeqEmp = N.SeqEmp AND C.CodLoj = N.CodLoj AND " & _
+                           "((P.SeqReg IS NULL AND SUBSTRING(C.CodRec,1,2) = 'NF' AND CONVERT(int,SUBSTRING(C.CodRec,3,8)) = N.SeqReg) OR " & _
+                           "(P.SeqReg IS NOT NULL AND SUBSTRING(C.CodRec,1,2) = 'PV' AND CONVERT(int,SUBSTRING(C.CodRec,3,7)) = P.SeqReg)) " & _
+                           "WHERE N.SeqReg = @SeqReg AND COALESCE(C.Valor,0) <> 0 " & _
+                           "UNION SELECT SeuNum, Data, Valor FROM StMovFatura WHERE SeqNot = @SeqReg ORDER BY Data"
         rs = oCmd.ExecuteReader()
         If rs.HasRows Then
             w.WriteStartElement("cobr")

@@ -39,7 +39,11 @@ Public Module Nota
                        "Qtde", i, "VlrUnit", If(i = 1, 3000.0, 25.0), "VlrTotal", If(i = 1, 3000.0, 50.0), "Descricao", If(i = 1, "NOTEBOOK", "MOUSE"),
                        "ClasFis", "01", "CodCfo", "510201", "SitTrib", "000", "VlrBase", If(i = 1, 3000.0, 50.0), "PerICMS", 18.0, "VlrICMS", If(i = 1, 540.0, 9.0))
             Next
-            Return CInt(Executa(cn, "SELECT MAX(SeqReg) FROM StMovNotaVda"))
+            Dim seq = CInt(Executa(cn, "SELECT MAX(SeqReg) FROM StMovNotaVda"))
+            ' two duplicates: the later one as the import writes them, the earlier one in StMovFatura
+            Insere(cn, "FinOprRecCobr", "SeqEmp", 1, "CodLoj", 1, "CodRec", "NF" & Format(seq, "00000000"), "CodSeq", 1, "SeuNum", "123/2", "Data", Today.AddDays(60), "Valor", 1525.0)
+            Insere(cn, "StMovFatura", "SeqNot", seq, "SeuNum", "123/1", "Data", Today.AddDays(30), "Valor", 1525.0)
+            Return seq
         End Using
     End Function
 

@@ -29,6 +29,8 @@ Public Class TransmitTests
             Dim proc = File.ReadAllText("nfe/Autorizados/" & chave & "-nfe.xml")
             Assert.Contains("<xProd>MOUSE</xProd>", proc)
             Assert.Contains("<protNFe", proc)
+            Assert.Contains("<cobr><dup><nDup>123/1</nDup><dVenc>" & Format(Today.AddDays(30), "yyyy-MM-dd") & "</dVenc><vDup>1525.00</vDup></dup>" & _
+                            "<dup><nDup>123/2</nDup><dVenc>" & Format(Today.AddDays(60), "yyyy-MM-dd") & "</dVenc><vDup>1525.00</vDup></dup></cobr>", proc)
             Assert.Equal(proc, Executa(cn, "SELECT ArqNFeAut FROM StMovNotaVdaNFe"))
         End Using
 
