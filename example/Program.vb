@@ -11,7 +11,6 @@ Module Program
         Dim o As Object = New ValvoRio.modEnvia
         Dim ok As Object = True
         Dim msg As String = ""
-        Dim n As Integer = a.Length
         Select Case a(0)
             Case "settings" ' [seqEmp]
                 o.mSubCriaParametros(Arg(a, 1, 1))

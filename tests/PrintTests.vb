@@ -108,4 +108,36 @@ Public Class PrintTests
         Assert.Contains("NOTEBOOK", texto)
         Assert.Contains("MOUSE", texto)
     End Sub
+
+    ''' <summary>The caller's own PDF-printer object, with the members mSubIniciaPDF uses.</summary>
+    Public Class ImpressoraPdf
+        Public Property NewPrinterName As String = "PDF"
+        Public Property PaperSize As Integer
+        Public Property DocumentOutputFormat As String
+        Public Property DocumentOutputName As String
+        Public Property DocumentOutputPath As String
+        Public Function StartPrinting() As Long
+            Return 0
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub PdfPrinterObjectIsPreparedForTheDocument()
+        Dim dc As New ImpressoraPdf, doc As New Drawing.Printing.PrintDocument
+        Assert.True(Roda(Function(m) m.mSubIniciaPDF(dc, "/tmp/notas", "nota.pdf", doc)))
+        Assert.Equal("PDF", doc.PrinterSettings.PrinterName)
+        Assert.Equal({"9", "PDF", "nota.pdf", "/tmp/notas"}, {CStr(dc.PaperSize), dc.DocumentOutputFormat, dc.DocumentOutputName, dc.DocumentOutputPath})
+
+        ' an object without StartPrinting: the printer program is not installed
+        Mensagens.Clear()
+        Assert.False(Roda(Function(m) m.mSubIniciaPDF(New Object(), "/tmp/notas", "nota.pdf", doc)))
+        Assert.StartsWith("Precisa ser instalado", Mensagens.Single())
+    End Sub
+
+    <Fact>
+    Public Sub FirstPhoneIsTheTextBeforeTheSlash()
+        Dim m As New ValvoRio.modEnvia()
+        Assert.Equal("(11) 2626-3030", m.gFunRetorna1Fone("(11) 2626-3030/2626-3031"))
+        Assert.Equal("(11) 2626-3030", m.gFunRetorna1Fone("(11) 2626-3030"))
+    End Sub
 End Class
