@@ -17,10 +17,7 @@ Public Class MailTests
     Public Sub InvoiceIsMailedToEachAddressWithItsXml()
         Dim seq = Autorizada("dbmail", 501)
         ConfiguraSmtp()
-        Dim ch As String
-        Using cn = Conecta("dbmail")
-            ch = CStr(Executa(cn, "SELECT ChaveAcesso FROM StMovNotaVda"))
-        End Using
+        Dim ch = Chave("dbmail")
         Roda(Function(m)
                  m.mSubEnviaEmail("cliente1@dest.example;cliente2@dest.example", Servidor, "dbmail", "sa", SenhaSa, seq, 1)
                  Return True
@@ -36,10 +33,7 @@ Public Class MailTests
         Dim seq = Autorizada("dbmailc", 502), msg As String = ""
         Assert.True(Roda(Function(m) m.gFunCancelaNFE(Servidor, "dbmailc", "sa", SenhaSa, seq, "1.0", "1", "Cancelamento por erro de digitacao", msg, 1)), msg)
         ConfiguraSmtp()
-        Dim ch As String
-        Using cn = Conecta("dbmailc")
-            ch = CStr(Executa(cn, "SELECT ChaveAcesso FROM StMovNotaVda"))
-        End Using
+        Dim ch = Chave("dbmailc")
         Roda(Function(m)
                  m.mSubEnviaEmail("cancelada@dest.example", Servidor, "dbmailc", "sa", SenhaSa, seq, 1)
                  Return True
