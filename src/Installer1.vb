@@ -60,8 +60,7 @@ Imports System.Drawing.Printing
         Dim scsql As New ServiceController(servicenamesql)
         Try
             ' Reading Status throws when no service has this name, which is how absence is
-            ' detected. The Try also covers the log call, so an exception from the web log is
-            ' handled the same as a missing service.
+            ' detected. gWebGravaLog keeps its own errors, so an unreachable web log stops no step.
             gWebGravaLog(servicenamesql & ": " & scsql.Status.ToString())
             fServerInstalled = True
         Catch ex As Exception
@@ -90,8 +89,8 @@ Imports System.Drawing.Printing
                 Try
                     '' start the service if the current status is stopped.
                     scsql.Start()
-                    ' With no timeout given, this waits until the service reports Running.
-                    scsql.WaitForStatus(ServiceControllerStatus.Running)
+                    ' Waits up to a minute for Running; a service that stops again times out here.
+                    scsql.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromMinutes(1))
                     gWebGravaLog("The service is now " + scsql.Status.ToString())
                     Installed = True
                 Catch ex As Exception
@@ -103,8 +102,9 @@ Imports System.Drawing.Printing
             If Installed Then
                 fInstalled = False
                 ' Late-bound COM object, so its members are resolved at run time.
-                Dim sqlserver1 As Object = CreateObject("SQLDMO.SQLServer")
+                Dim sqlserver1 As Object = Nothing
                 Try
+                    sqlserver1 = CreateObject("SQLDMO.SQLServer")
                     sqlserver1.LoginSecure = True ' Windows mode
                     ' Windows authentication is used, so no login or password is passed.
                     sqlserver1.Connect(machine & "\SYDEVIK", Nothing, Nothing)
@@ -154,9 +154,11 @@ Imports System.Drawing.Printing
                         gWebGravaLog("sydevikdb já anexado")
                     End If
                 End If
+                If fInstalled Then sqlserver1.DisConnect()
                 sqlserver1 = Nothing
             End If
         End If
+        scsql.Dispose()
         scsql = Nothing
     End Sub
     Private Sub NavigateWebURL(ByVal URL As String, Optional ByVal browser As String = "default")
@@ -181,7 +183,10 @@ Imports System.Drawing.Printing
         Dim Vcnpj As Object = gFunGetmacAdress()
         Dim WMachine As String = System.Environment.MachineName
         Dim WOsVersion As String = System.Environment.OSVersion.Version.ToString()
-        myLog.gravalog(CStr(Vcnpj), "INSTALL", vLog, WOsVersion, WMachine)
+        Try
+            myLog.gravalog(CStr(Vcnpj), "INSTALL", vLog, WOsVersion, WMachine)
+        Catch ex As Exception
+        End Try
         myLog = Nothing
 
     End Sub

@@ -69,7 +69,7 @@ Module modDB
 
       gSubOpenDataAdapter = True
       Try
-         vQuery = New SqlDataAdapter(vSQL, gDbSys)
+         vQuery = New SqlDataAdapter(vSQL, vDbSys)
       Catch e As SqlException
          ShowErrors(e)
          gSubOpenDataAdapter = False
@@ -183,17 +183,18 @@ Module modDB
       vRet = WritePrivateProfileString("Database", "Server", gServerName, vDir & "\PCPMagic.ini")
 
       ' SA gets sequence 0, which later grants every activity and triggers the default-data setup.
-      ' If sp_helpuser returns no row, gnSeqUsu keeps its previous value.
+      ' If sp_helpuser finds no user, gnSeqUsu is -1, which no habilitation names.
       If Trim(UCase(gsUserId)) = "SA" Then
          gnSeqUsu = 0
       Else
+         gnSeqUsu = -1
          vSQL = "sp_helpuser '" & Replace(gsUserId, "'", "''") & "'"
          If gSubOpenDynaset(gDbSys, vSQL, vQuery) Then
             If vQuery.Read Then
                gnSeqUsu = vQuery("UserID")
             End If
+            vQuery.Close()
          End If
-         vQuery.Close()
       End If
 
       gMachineName = System.Environment.MachineName
@@ -257,7 +258,7 @@ Module modDB
          End If
       End If
       vQuery.Close()
-      If vPalavra <> "" Then Call gSubExecutaSQL(gDbSys, vPalavra, False)
+      If vPalavra <> "" Then Call gSubExecutaSQL(gDbSys, vPalavra, False) : vPalavra = ""
 
       vSQL = ""
       vSQL = vSQL & "SELECT "
@@ -378,6 +379,13 @@ Module modDB
                 Replace(Trim(vPalavra), "'", "''") & "','" & _
                 Replace(Trim(vDefault), "'", "''") & "','')"
          Call gSubExecutaSQL(gDbSys, vSQL)
+         ' The new name takes slot i, where the search stopped, so the cache stays in order.
+         ReDim Preserve gParametro(UBound(gParametro) + 1)
+         For vFlaAchei = UBound(gParametro) - 1 To i + 1 Step -1
+            gParametro(vFlaAchei) = gParametro(vFlaAchei - 1)
+         Next
+         gParametro(i).Parametro = UCase(Trim(vPalavra))
+         gParametro(i).Valor = Trim(vDefault)
          gFunPegaParametro = vDefault
       End If
 
@@ -588,7 +596,10 @@ Module modDB
          gMachineName = System.Environment.MachineName
       End If
 
-      WsXML.gravalog(gMacAddress, "", vLog, "ValvoRio", gMachineName)
+      Try
+         WsXML.gravalog(gMacAddress, "", vLog, "ValvoRio", gMachineName)
+      Catch ex As Exception
+      End Try
 
    End Sub
 

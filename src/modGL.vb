@@ -909,11 +909,11 @@ Module modGL
                 lsValor = vDefault
                 '//Key do registro para parametros fixo por estação
                 My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\TorleTec\" & lsPath, vChave, vDefault)
+            Else
+                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\TorleTec\" & lsPath, vChave, lsValor)
             End If
-            ' This runs whenever the per-folder value was empty. The root-level value is
-            ' overwritten with "" after being read, and only vDefault is ever written to the
-            ' per-folder key. A setting found only at the root level is therefore returned by this
-            ' call but is gone from the root afterwards.
+            ' This runs whenever the per-folder value was empty. A value found at the root level
+            ' moves to the per-folder key above, and the root-level value is overwritten with "".
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\TorleTec", vChave, "")
 
             gFunPegaRegistro = lsValor

@@ -32,6 +32,28 @@ Public Class DbTests
     End Sub
 
     <Fact>
+    Public Sub LoginThatNamesNoDatabaseUserGetsNoSaRights()
+        NovoBanco("dbren")
+        Using cn = Conecta("dbren")
+            Executa(cn, "CREATE USER vendas WITH PASSWORD = 'v1'")
+            ' the database user is renamed; the login keeps its name
+            Executa(cn, "ALTER USER vendas WITH NAME = loja")
+        End Using
+        ValvoRio.gnSeqUsu = 0
+        ValvoRio.gsUserId = "vendas"
+        ValvoRio.gsSenhaUsuario = "v1"
+        Mensagens.Clear()
+        RunSta(Sub() Assert.True(ValvoRio.gSubAbreDatabase()), Sub(f) Responde(f, True))
+        Assert.Contains(Mensagens, Function(m) m.Contains("not a user"))
+        Assert.NotEqual(0, ValvoRio.gnSeqUsu)
+        ValvoRio.gDbSys.Close()
+        ' the SA setup did not run
+        Using cn = Conecta("dbren")
+            Assert.Equal(0, Executa(cn, "SELECT COUNT(*) FROM SysEmpresa"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ParameterIsStoredAndReturned()
         NovoBanco("dbpar")
         RunSta(Sub()
@@ -39,6 +61,11 @@ Public Class DbTests
                    Assert.Equal("3", ValvoRio.gFunPegaParametro("gParTeste", "3"))
                    ValvoRio.gSubCargaParametro()
                    Assert.Equal("3", ValvoRio.gFunPegaParametro("gParTeste", "9"))
+                   ' a new name asked twice before the cache is reloaded is stored once
+                   Assert.Equal("5", ValvoRio.gFunPegaParametro("gParOutro", "5"))
+                   Assert.Equal("5", ValvoRio.gFunPegaParametro("gParOutro", "6"))
+                   Assert.Equal("3", ValvoRio.gFunPegaParametro("gParTeste", "9"))
+                   Assert.Equal(1, Executa(ValvoRio.gDbSys, "SELECT COUNT(*) FROM SysParametro WHERE Parametro = 'gParOutro'"))
                    ValvoRio.gDbSys.Close()
                End Sub, Sub(f) f.Close())
     End Sub

@@ -1,8 +1,9 @@
 Public Class InstallTests
 
     ''' <summary>Runs the custom action as the setup does, answering its question with vSim.</summary>
-    Private Shared Function Instala(ByVal vSim As Boolean) As Exception
+    Private Shared Function Instala(ByVal vSim As Boolean, Optional ByVal vLogWeb As String = Nothing) As Exception
         ServiceTests.Configura("2.00")
+        If vLogWeb IsNot Nothing Then ValvoRio.My.MySettings.Default("ValvoRio_br_com_sydevik_www_validaempresa") = vLogWeb
         Dim erro As Exception = Nothing
         RunSta(Sub()
                    ' what the setup program does with the assembly's RunInstaller(True) classes
@@ -29,6 +30,11 @@ Public Class InstallTests
         Assert.Null(Instala(True))
         Assert.Contains("CNPJ=INSTALL | log=Não tem MSSQL$SYDEVIK Instalado", LogWeb())
         Assert.Contains("log=Continuou sem o SQL Server Instalado", LogWeb())
+    End Sub
+
+    <Fact>
+    Public Sub UnreachableWebLogStopsNoStep()
+        Assert.Null(Instala(True, "http://127.0.0.1:9/webservice/validaempresa.asmx"))
     End Sub
 
     <Fact>

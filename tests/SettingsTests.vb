@@ -21,6 +21,14 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub SettingOfTheSharedKeyMovesToTheFolderKey()
+        ValvoRio.gFunGravaRegistro("TesteRaiz", "", 1)
+        Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\Software\TorleTec", "TesteRaiz", "7")
+        Assert.Equal("7", ValvoRio.gFunPegaRegistro("TesteRaiz", "0", 1))
+        Assert.Equal("7", ValvoRio.gFunPegaRegistro("TesteRaiz", "0", 1))
+    End Sub
+
+    <Fact>
     Public Sub SettingsKeyAndFolderOfAUnixPath()
         ' the settings key of a folder, as for C:\Home\X\Nfe
         Assert.Equal("HomeXNfe", ValvoRio.gFunGetPath("/home/x/Nfe"))

@@ -57,7 +57,7 @@ Public Class Engine
         cn.Open()
         Registra()
         Exec("CREATE TABLE IF NOT EXISTS SysObjects (id INTEGER PRIMARY KEY AUTOINCREMENT, name varchar(128) COLLATE TSQL, xtype char(2), base_schema_ver int DEFAULT 0, corpo text);" &
-             "CREATE TABLE IF NOT EXISTS sysusers (uid INTEGER PRIMARY KEY AUTOINCREMENT, name varchar(128) COLLATE TSQL, issqlrole int, senha varchar(128));" &
+             "CREATE TABLE IF NOT EXISTS sysusers (uid INTEGER PRIMARY KEY AUTOINCREMENT, name varchar(128) COLLATE TSQL, issqlrole int, senha varchar(128), login varchar(128) COLLATE TSQL);" &
              "CREATE TABLE IF NOT EXISTS Syspermissions (id int, grantee int, actadd int, actmod int)")
     End Sub
 
@@ -70,10 +70,10 @@ Public Class Engine
         cn.Dispose()
     End Sub
 
-    ''' <summary>A login: sa with the server's password, or a user of this database.</summary>
+    ''' <summary>A login: sa with the server's password, or the login of a user of this database.</summary>
     Public Function Autentica(vUsuario As String, vSenha As String, vSenhaSa As String) As Boolean
         If vUsuario.Equals("sa", StringComparison.OrdinalIgnoreCase) Then Return vSenha = vSenhaSa
-        Return Escalar("SELECT COUNT(*) FROM sysusers WHERE issqlrole = 0 AND name = @n AND senha = @s",
+        Return Escalar("SELECT COUNT(*) FROM sysusers WHERE issqlrole = 0 AND login = @n AND senha = @s",
                        New Object() {"@n", vUsuario, "@s", vSenha}) > 0
     End Function
 
@@ -179,7 +179,13 @@ Public Class Engine
                 For Each o In u.UserOptions
                     If TypeOf o Is LiteralPrincipalOption Then senha = DirectCast(o, LiteralPrincipalOption).Value.Value
                 Next
-                Exec("INSERT INTO sysusers (name, issqlrole, senha) VALUES (@n, 0, @s)", New Object() {"@n", u.Name.Value, "@s", senha})
+                Exec("INSERT INTO sysusers (name, issqlrole, senha, login) VALUES (@n, 0, @s, @n)", New Object() {"@n", u.Name.Value, "@s", senha})
+            Case TypeOf st Is AlterUserStatement
+                ' WITH NAME renames the database user; its login keeps the old name
+                Dim u = DirectCast(st, AlterUserStatement)
+                For Each o In u.UserOptions.OfType(Of IdentifierPrincipalOption)().Where(Function(x) x.OptionKind = PrincipalOptionKind.Name)
+                    Exec("UPDATE sysusers SET name = @novo WHERE issqlrole = 0 AND name = @n", New Object() {"@n", u.Name.Value, "@novo", o.Identifier.Value})
+                Next
             Case TypeOf st Is CreateDatabaseStatement
                 Dim nome = NomeBanco(DirectCast(st, CreateDatabaseStatement).DatabaseName.Value)
                 If File.Exists(Path.Combine(dataDir, nome & ".db")) Then Throw New TsqlException(1801, "Database '" & nome & "' already exists. Choose a different database name.")
@@ -252,7 +258,7 @@ Public Class Engine
                 End If
                 Exec("INSERT INTO sysusers (name, issqlrole) VALUES (@n, 1)", New Object() {"@n", args(0)})
             Case "sp_helpuser"
-                Dim r = Consulta("SELECT name AS UserName, 'public' AS RoleName, name AS LoginName, '" & Banco & "' AS DefDBName, 'dbo' AS DefSchemaName, uid AS UserID, NULL AS SID FROM sysusers WHERE issqlrole = 0 AND name = @n", New Object() {"@n", args(0)})
+                Dim r = Consulta("SELECT name AS UserName, 'public' AS RoleName, login AS LoginName, '" & Banco & "' AS DefDBName, 'dbo' AS DefSchemaName, uid AS UserID, NULL AS SID FROM sysusers WHERE issqlrole = 0 AND name = @n", New Object() {"@n", args(0)})
                 If r.Linhas.Count = 0 Then Throw New TsqlException(15198, "The name supplied (" & args(0) & ") is not a user, role, or aliased login.", True)
                 saida.Add(r)
             Case Else
