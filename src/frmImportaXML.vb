@@ -807,6 +807,10 @@ Public Class frmImportaXML
         vChaAce = ""
         vTipCliXML = 0
         vEndUF = ""
+        cmdImpArq.Enabled = False
+        Me.cmdImporta.Enabled = False
+        Me.lstArquivos.Enabled = False
+        Me.chkCheckAll.Enabled = False
 
         For vContImp = 0 To (Me.lstArquivos.Items.Count - 1)
             If Me.lstArquivos.Items(vContImp).Checked Then
@@ -1231,6 +1235,9 @@ Public Class frmImportaXML
                                     vNode = vNodeTot.ChildNodes(vContTot)
                                     vNode = gFunRetXML(vNode, "imposto")
 
+                                    ' The IPI and MVA rates are the item's own, 0 when it has none.
+                                    vPerIPI = 0
+                                    vPerMVA = 0
                                     vNodeIPI = gFunRetXML(vNode, "IPI")
                                     If Not vNodeIPI Is Nothing Then
                                         vNodeIPI = gFunRetXML(vNodeIPI, "IPITrib")
@@ -1732,6 +1739,10 @@ Public Class frmImportaXML
                 vXMLDoc = Nothing
             End If
         Next vContImp
+        cmdImpArq.Enabled = True
+        Me.cmdImporta.Enabled = True
+        Me.lstArquivos.Enabled = True
+        Me.chkCheckAll.Enabled = True
         gDbSys.Dispose()
         gDbSys.Close()
 

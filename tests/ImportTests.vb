@@ -40,6 +40,11 @@ Public Class ImportTests
             File.Copy("nfe/Autorizados/" & k & "-nfe.xml", "imp/" & k & "-nfe.xml")
         Next
         File.Copy("nfe/Autorizados/" & k2 & "-procCancNFe.xml", "imp/" & k2 & "-procCancNFe.xml")
+        ' the first invoice's notebook gets IPI and an ST margin; its mouse, of another NCM, has neither
+        Dim a1 = "imp/" & k1 & "-nfe.xml"
+        File.WriteAllText(a1, File.ReadAllText(a1).Replace("<vICMS>540.00</vICMS></ICMS00></ICMS>",
+            "<vICMS>540.00</vICMS><pMVAST>40.00</pMVAST></ICMS00></ICMS><IPI><cEnq>999</cEnq><IPITrib><CST>50</CST><vBC>3000.00</vBC><pIPI>10.00</pIPI><vIPI>300.00</vIPI></IPITrib></IPI>").
+            Replace("<xProd>MOUSE</xProd><NCM>84713012</NCM>", "<xProd>MOUSE</xProd><NCM>84716053</NCM>"))
         NovoBanco("dbimp")
         Using cn = Conecta("dbimp")
             Insere(cn, "SysEmpresa", "CodEmp", "0001", "SeqGrp", 1, "NomEmp", "Empresa", "DocCGC", CNPJ, "EndUFE", "SP")
@@ -60,6 +65,10 @@ Public Class ImportTests
             Assert.Equal(4, Executa(cn, "SELECT COUNT(*) FROM StMovItemVda"))
             Assert.Equal(3050D, CDec(Executa(cn, "SELECT VlrTotal FROM StMovNotaVda WHERE ChaveAcesso = '" & k1 & "'")))
             Assert.Contains("<retCancNFe", CStr(Executa(cn, "SELECT ArqNFeCan FROM StMovNotaVdaNFe WHERE ArqNFeCan IS NOT NULL")))
+            ' IPI and MVA stay with the notebook
+            Assert.Equal(1, Executa(cn, "SELECT COUNT(*) FROM StMovItemVda WHERE PerIPI <> 0"))
+            Assert.Equal(1, Executa(cn, "SELECT COUNT(*) FROM SysClasFiscal WHERE AliIPI <> 0"))
+            Assert.Equal(1, Executa(cn, "SELECT COUNT(*) FROM SysClasEst"))
         End Using
 
         ' the same files again add no invoice
