@@ -642,7 +642,7 @@ Partial Public Class modEnvia
                         ' and the row moves to the top of the box used on later pages
                         ' (mnTopQuadProd2). This is the same rule the printing pass applies
                         ' with HasMorePages.
-                        If mnY > mnTop + mnBotQuadProd * gCen2Pix() Then
+                        If mnY + mnSubTot2 > mnTop + mnBotQuadProd * gCen2Pix() Then
                             mnQtdPag = mnQtdPag + 1
                             mnPrtIniVIP1 = mnTop + mnTopQuadProd2 * gCen2Pix()
                         End If
@@ -689,10 +689,10 @@ Partial Public Class modEnvia
                 ' they are counted with the same fit rule.
                 If mnFlaTotDev = 1 Or mnFlaTotDev = 2 Then
 
-                    mnPrtIniVIP1 = mnPosItens + 0.3 * gCen2Pix()
+                    mnPrtIniVIP1 = mnPrtIniVIP1 + 0.3 * gCen2Pix()
                     mnIni = mnLef + 0.25 * gCen2Pix()
                     mnFim = mnLef + 20.1 * gCen2Pix()
-                    mnPrtIniVIP1 = mnPosItens + 0.4 * gCen2Pix()
+                    mnPrtIniVIP1 = mnPrtIniVIP1 + 0.1 * gCen2Pix()
 
                     sSql = ""
                     sSql = sSql & "SELECT  "
@@ -1584,13 +1584,16 @@ Partial Public Class modEnvia
                     mpPct.X = mnLef + 0.28 * gCen2Pix()
                     gfunPrintTexto(msTex, mpPct, 600, fonte, Brushes.Black, "L", e, False)
 
-                    ' An empty FreCta or a value of 1 prints 0, and 2 prints 1.
+                    ' An empty FreCta or a value of 1 prints 0, 2 prints 1, and any other value
+                    ' prints nothing.
                     If gFunMostra(RdoCab, "FreCta", "") = "" Then
                         msTex = "0"
                     ElseIf gFunMostra(RdoCab, "FreCta", "") = 1 Then
                         msTex = "0"
                     ElseIf gFunMostra(RdoCab, "FreCta", "") = 2 Then
                         msTex = "1"
+                    Else
+                        msTex = ""
                     End If
                     mpPct.Y = mnTop + 15.11 * gCen2Pix()
                     mpPct.X = mnLef + 11.55 * gCen2Pix()
@@ -2282,6 +2285,7 @@ Partial Public Class modEnvia
                                 mpPct.Y = mnPosItens + 0.37 * gCen2Pix()
                                 mpPct.X = mnLef + 0.28 * gCen2Pix()
                                 gfunPrintTexto(msTex, mpPct, 500, fonte, Brushes.Black, "L", e, False)
+                                fonte = New Font(msFonte, 7, FontStyle.Regular)
 
                                 mnPrtIniVIP1 = mnPosItens + 0.3 * gCen2Pix()
                                 mnIni = mnLef + 0.25 * gCen2Pix()
@@ -2374,15 +2378,14 @@ Partial Public Class modEnvia
                         ' Changing one without the other repeats or skips grouped lines across
                         ' a page break.
                         sSql = sSql & "ORDER BY "
-                        sSql = sSql & "     StCadPro.Descricao, "
-                        sSql = sSql & "     StCadPro.CodPrd "
+                        sSql = sSql & "     RTRIM(StCadPro.Descricao) + RTRIM(StCadPro.CodPrd) "
 
                         If gSubOpenDynaset(gDbSys, sSql, RdoCab) Then
 
-                            ' On the first page the grouped lines start after an extra
-                            ' separator below the regular items. On later pages they start at
-                            ' the top of the box.
-                            If mnIndPag = 1 Then
+                            ' On the first page, or below regular items printed on this page,
+                            ' the grouped lines start after an extra separator. Otherwise they
+                            ' start at the top of the box.
+                            If mnIndPag = 1 Or mnPosItens <> 0 Then
                                 mnPrtIniVIP1 = mnPrtIniVIP1 + 0.3 * gCen2Pix()
                                 mnIni = mnLef + 0.25 * gCen2Pix()
                                 mnFim = mnLef + 20.1 * gCen2Pix()
@@ -2533,6 +2536,9 @@ Partial Public Class modEnvia
                                 mnPrtIniVIP1 = mnPosItens + 0.4 * gCen2Pix()
 
                             Loop
+                            ' All grouped lines are printed: a key just past the last one keeps
+                            ' a call that only continues the notes from printing it again.
+                            msDescComp = msDescComp & "0"
 
                             RdoCab.Close()
                         End If

@@ -60,6 +60,7 @@ Module modPrint
 
         vvTexto = vTexto
         vTamanho = New SizeF
+        vPosX = vPos.X
 
         If vWidth <> 0 Then
             vvTexto = mSubQuebraTexto(vvTexto, vWidth, vFont, e)
@@ -80,10 +81,10 @@ Module modPrint
             If vAlign = "C" Then
                 ' With vWidth 0, "C" centres on vPos.X and "R" ends at vPos.X. Any other vAlign
                 ' prints left-aligned.
-                vPos.X = vPos.X + ((vWidth - vTamanho.Width) / 2)
+                vPos.X = vPosX + ((vWidth - vTamanho.Width) / 2)
                 e.Graphics.DrawString(vImp, vFont, vBrush, vPos)
             ElseIf vAlign = "R" Then
-                vPos.X = vPos.X + (vWidth - vTamanho.Width)
+                vPos.X = vPosX + (vWidth - vTamanho.Width)
                 e.Graphics.DrawString(vImp, vFont, vBrush, vPos)
             Else
                 e.Graphics.DrawString(vImp, vFont, vBrush, vPos)
@@ -110,6 +111,7 @@ Module modPrint
 
         vvTexto = vTexto
         vTamanho = New SizeF
+        vPosX = vPos.X
 
         If vWidth <> 0 Then
             vvTexto = mSubQuebraTexto(vvTexto, vWidth, vFont, e)
@@ -128,9 +130,9 @@ Module modPrint
             vTamanho = e.Graphics.MeasureString(vImp, vFont)
 
             If vAlign = "C" Then
-                vPos.X = vPos.X + ((vWidth - vTamanho.Width) / 2)
+                vPos.X = vPosX + ((vWidth - vTamanho.Width) / 2)
             ElseIf vAlign = "R" Then
-                vPos.X = vPos.X + (vWidth - vTamanho.Width)
+                vPos.X = vPosX + (vWidth - vTamanho.Width)
             End If
 
             If vvTexto <> "" Then
@@ -301,7 +303,9 @@ Module modPrint
             vRetPath.Y = vTop 'define posição vertical
             'imprime imagem convertida para bitmap no contexto de impressao respeitando tamanhoe e posição 
             e.Graphics.DrawImage(vPicLogo.Image, vRetPath)
+            vPicLogo.Image.Dispose()
         End If
+        vPicLogo.Dispose()
     End Sub
     'Sub que converte uma imagem Jpeg em bitmap antes de ser impressa em pictureBox
     Sub mSubConvBitmap(ByVal vPicture As PictureBox)
@@ -322,6 +326,7 @@ Module modPrint
 
         ' Atribui o bitmap para a imagem do pictureBox
         vPicture.Image = bitmap1
+        img.Dispose()
     End Sub
 
     Function mSubFormaCodBarra(ByVal vCodigo As String) As String
@@ -490,15 +495,17 @@ Module modPrint
 
         For i = 1 To Len(vCodAux)
             If i Mod 2 = 1 Then
+                vPen.Dispose()
                 vPen = New Pen(System.Drawing.Color.FromArgb(255, 0, 0, 0), 1)
                 For j = 1 To VB.Val(Mid(vCodAux, i, 1))
                     e.Graphics.DrawLine(vPen, vPosPen, vY, vPosPen, vPosFim)
                     vPosPen = vPosPen + (0.02 * gCen2Pix)
                 Next
             Else
-                vPosPen = vPosPen + VB.Val(Mid(vCodAux, i, 1))
+                vPosPen = vPosPen + VB.Val(Mid(vCodAux, i, 1)) * (0.02 * gCen2Pix)
             End If
         Next
+        vPen.Dispose()
     End Sub
 
 End Module

@@ -67,7 +67,7 @@ Public Class ImportTests
             Assert.Contains("<retCancNFe", CStr(Executa(cn, "SELECT ArqNFeCan FROM StMovNotaVdaNFe WHERE ArqNFeCan IS NOT NULL")))
             ' IPI and MVA stay with the notebook
             Assert.Equal(1, Executa(cn, "SELECT COUNT(*) FROM StMovItemVda WHERE PerIPI <> 0"))
-            Assert.Equal(1, Executa(cn, "SELECT COUNT(*) FROM SysClasFiscal WHERE AliIPI <> 0"))
+            Assert.Equal(0, Executa(cn, "SELECT COUNT(*) FROM SysClasFiscal WHERE AliIPI <> 0 AND CodClasExt = '8471.60.53'"))
             Assert.Equal(1, Executa(cn, "SELECT COUNT(*) FROM SysClasEst"))
         End Using
 

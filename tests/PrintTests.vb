@@ -109,6 +109,81 @@ Public Class PrintTests
         Assert.Contains("MOUSE", texto)
     End Sub
 
+    ''' <summary>The words of the newest PDF in ~/PDF: page, text, top and height, from pdftotext -bbox.</summary>
+    Private Shared Function Palavras() As List(Of Tuple(Of Integer, String, Double, Double))
+        Dim arq = New DirectoryInfo(PastaPdf).GetFiles("*.pdf").OrderBy(Function(f) f.LastWriteTimeUtc).Last().FullName
+        Dim p = Process.Start(New ProcessStartInfo("pdftotext", "-bbox """ & arq & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim html = p.StandardOutput.ReadToEnd()
+        p.WaitForExit()
+        Dim lista As New List(Of Tuple(Of Integer, String, Double, Double)), pagina = 0
+        For Each m As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(html, "<page|yMin=""([\d.]+)"" xMax=""[\d.]+"" yMax=""([\d.]+)"">([^<]*)</word>")
+            If m.Value = "<page" Then
+                pagina += 1
+            Else
+                Dim yMin = Double.Parse(m.Groups(1).Value, Globalization.CultureInfo.InvariantCulture)
+                lista.Add(Tuple.Create(pagina, m.Groups(3).Value, yMin, Double.Parse(m.Groups(2).Value, Globalization.CultureInfo.InvariantCulture) - yMin))
+            End If
+        Next
+        Return lista
+    End Function
+
+    <Fact>
+    Public Sub LongDanfeKeepsItsRowsApartAndInTheirFont()
+        Dim seq = Autorizada("dbprtlon", 406)
+        Using cn = Conecta("dbprtlon")
+            Insere(cn, "SysNatOperacao", "CodCfo", "510201", "NomCfo", "VENDA", "FlaComp", 1, "FlaImp", 1)
+            ' notebook and mouse come from another movement: grouped lines after the regular rows
+            Executa(cn, "UPDATE StMovItemVda SET CodMovSeq = 1")
+            ' notes that fit below the grouped lines of no page but the last
+            Executa(cn, "UPDATE StMovNotaVda SET ObsCorpNota = '" & String.Join(vbCrLf, Enumerable.Range(1, 56).Select(Function(i) "OBS" & i)) & "'")
+            For i = 1 To 24
+                Insere(cn, "StMovItemVda", "TipMov", "VEND", "SeqEmp", 1, "CodLoj", 1, "CodMov", 1, "CodMat", "P" & Format(i, "00"), "SeqOrdDoc", 10 + i,
+                       "Qtde", 1, "VlrUnit", 1.0, "VlrTotal", 1.0, "Descricao", "ITEM" & Format(i, "00"), "CodCfo", "510201", "SitTrib", "010",
+                       "VlrIcmsSub", If(i = 3, 5.0, 0.0), "VlrBaseSub", If(i = 3, 30.0, 0.0))
+            Next
+        End Using
+        ValvoRio.gFunGravaRegistro("PrintPreview", "0", 1)
+        ValvoRio.gFunGravaRegistro("FlaPrintPDF", "0", 1)
+        ValvoRio.gFunGravaRegistro("FlaPrtDadAdic", "1", 1)
+        Try
+            Imprime("dbprtlon", seq)
+        Finally
+            ValvoRio.gFunGravaRegistro("FlaPrtDadAdic", "0", 1)
+        End Try
+        Dim w = Palavras()
+        ' (rows near the foot of page 1 fall off the PDF: see the README on DrawString under CUPS)
+        Dim itens = w.Where(Function(x) x.Item2 Like "ITEM##").ToDictionary(Function(x) x.Item2)
+        ' rows after the one with its substitution-ICMS line keep the items' font
+        Assert.Equal(itens("ITEM02").Item4, itens("ITEM06").Item4, 1)
+        ' the grouped lines follow the regular rows on the page where these end
+        Dim ultimo = itens("ITEM24"), notebook = w.First(Function(x) x.Item2 = "NOTEBOOK")
+        Assert.Equal(ultimo.Item1, notebook.Item1)
+        Assert.True(notebook.Item3 > ultimo.Item3, notebook.Item3 & " <= " & ultimo.Item3)
+        Assert.Single(w, Function(x) x.Item2 = "MOUSE")
+        Assert.Single(w, Function(x) x.Item2 = "NOTEBOOK")
+    End Sub
+
+    <Fact>
+    Public Sub CentredLinesAndBarcodeModulesKeepTheirPlaceAndScale()
+        Using bmp As New Drawing.Bitmap(400, 100), g = Drawing.Graphics.FromImage(bmp), fonte As New Drawing.Font("DejaVu Sans", 10)
+            g.Clear(Drawing.Color.White)
+            Dim e As New Drawing.Printing.PrintPageEventArgs(g, New Drawing.Rectangle(0, 0, 400, 100), New Drawing.Rectangle(0, 0, 400, 100), Nothing)
+            ' each line of a centred text is centred in the same box
+            Dim pos As New Drawing.PointF(100, 0)
+            ValvoRio.gfunPrintTexto("A" & vbNewLine & "BBBB", pos, 200, fonte, Drawing.Brushes.Black, "C", e)
+            Assert.Equal(100 + (200 - g.MeasureString("BBBB", fonte).Width) / 2, pos.X, 3)
+
+            ' bars and spaces advance by the same module of 0.02 cm
+            g.Clear(Drawing.Color.White)
+            Dim codigo = "35" & New String("1"c, 42)
+            ValvoRio.mSubPrintCodBar128C(codigo, e, 10, 10)
+            Dim modulos = ValvoRio.mSubFormaCodBarra(codigo).Sum(Function(c) Val(c))
+            Dim colunas = Enumerable.Range(0, 400).Where(Function(x) bmp.GetPixel(x, 30).R < 250).ToList()
+            Dim largura = (modulos - 1) * 0.02 * 39
+            Assert.InRange(colunas.Last() - colunas.First(), largura - 2, largura + 2)
+        End Using
+    End Sub
+
     ''' <summary>The caller's own PDF-printer object, with the members mSubIniciaPDF uses.</summary>
     Public Class ImpressoraPdf
         Public Property NewPrinterName As String = "PDF"
