@@ -248,6 +248,7 @@ Partial Public Class modEnvia
         ' empty name.
         gFunGravaRegistro("cert", "", gnSeqEmp)
 
+        gDbSys.Close()
         gFunCancelaNFE = False
         vMsgErro = "Erro na assinatura eletronica: " & dsCertSerial
         vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)
@@ -256,12 +257,18 @@ Partial Public Class modEnvia
     End If
 
     ret = objAssinatura.Assinar(xml, "infCanc", dsCert)
-    ' Only a return of 0 overwrites the request file with the signed text.
+    ' Only a return of 0 overwrites the request file with the signed text; any other return
+    ' stops here with the signing error.
     If ret = 0 Then
         ' Sucesso - salva em arquivo
         Dim gravar As System.IO.StreamWriter = System.IO.File.CreateText(dsPath & "\" & "Temporario" & "\" & dsArquivoXml)
         gravar.Write(objAssinatura.XMLStringAssinado)
         gravar.Close()
+    Else
+        gDbSys.Close()
+        gFunCancelaNFE = False
+        vMsgErro = gFunMsgErro("Erro na assinatura eletronica do XML", mnTipAmb, vVerPro)
+        Exit Function
     End If
 
     ' On first use the certificate subject is stored, and later calls look it up by that name.
@@ -279,6 +286,7 @@ Partial Public Class modEnvia
     'valida o arq XML assinado do pedido Cancelamento
     If mFunValidaXML((dsPath & "\" & "Temporario" & "\" & dsArquivoXml), dsPasta & "\" & dsNomeArqXSD) = False Then
         ' A schema failure returns False before anything is sent.
+        gDbSys.Close()
         gFunCancelaNFE = False
         vMsgErro = "Erro na validação do XML (" & dsNomeArqXSD & "): " & msErroStrCen
         vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)

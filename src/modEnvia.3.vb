@@ -158,14 +158,17 @@ Partial Public Class modEnvia
             Exit Function
         End If
 
-        ' On a non-zero return the unsigned file stays in place and still goes on to schema
-        ' validation.
+        ' A non-zero return stops here with the signing error.
         wRetorno = assinaNfe.Assinar(wXMLPedido, "infCanc", wCertificado)
 
         If wRetorno = 0 Then
             Dim sw As StreamWriter = File.CreateText(wPathArq + "\Temporario\" + wMensagemCanc)
             sw.Write(assinaNfe.XMLStringAssinado)
             sw.Close()
+        Else
+            gFunCancelaNFEMan = False
+            vMsgErro = gFunMsgErro("Erro na assinatura eletronica do XML", mnTipAmb, vVerPro)
+            Exit Function
         End If
 
         'salva certificado já usado para essa empresa.

@@ -195,6 +195,7 @@ Partial Public Class modEnvia
                 ' On a lookup error the stored name is blanked for this company.
                 gFunGravaRegistro("cert", "", gnSeqEmp)
 
+                gDbSys.Close()
                 gFunConsultaNFE = False
                 vMsgErro = "Erro na assinatura eletronica: " & ErrStr
                 vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)
@@ -217,6 +218,7 @@ Partial Public Class modEnvia
             ' The schema path is relative to the program folder and follows sVersao. For 2.01 it
             ' is "schemas\v2.01\consSitNFe_v2.01.xsd".
             If Not mFunValidaXML(wPath & "\Temporario\" & sFilePed, DirPcName & "\" & sSchemaAtual) Then
+                gDbSys.Close()
                 gFunConsultaNFE = False
                 vMsgErro = "Erro na validação do XML (" & sSchemaAtual & "): " & msErroStrCen
                 vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)

@@ -359,13 +359,14 @@ Partial Public Class modEnvia
                         ' The stored certificate name is blanked on error, so the next run reads
                         ' an empty name instead of the failing one.
                         gFunGravaRegistro("cert", "", gnSeqEmp)
+                        gDbSys.Close()
                         bRetorno = False
                         vMsgErro = "Erro na assinatura eletronica: " & sMsgCert
                         vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)
                     Else
                         iRet = oAssinatura.Assinar(sStr, "infInut", oCertificado)
                         ' The request file is overwritten only when Assinar returns 0. Otherwise
-                        ' the unsigned request stays on disk and goes on to validation.
+                        ' the signing error is returned and nothing is validated or sent.
                         If iRet = 0 Then
                             ctrlArq = File.CreateText(sPathPro & "\Temporario\" & sNomeArq)
                             ctrlArq.Write(oAssinatura.XMLStringAssinado)
@@ -379,7 +380,12 @@ Partial Public Class modEnvia
                         End If
 
                         ' validação
-                        If Not mFunValidaXML(sPathPro & "\Temporario\" & sNomeArq, sCaminhoLocal & "\" & vNomeSchema) Then
+                        If iRet <> 0 Then
+                            gDbSys.Close()
+                            bRetorno = False
+                            vMsgErro = gFunMsgErro("Erro na assinatura eletronica do XML", mnTipAmb, vVerPro)
+                        ElseIf Not mFunValidaXML(sPathPro & "\Temporario\" & sNomeArq, sCaminhoLocal & "\" & vNomeSchema) Then
+                            gDbSys.Close()
                             bRetorno = False
                             vMsgErro = "Erro na validação do XML (" & vNomeSchema & "): " & msErroStrCen
                             vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)

@@ -148,6 +148,7 @@ Partial Public Class modEnvia
                 sUF = gFunMostra(rs, "CodIBGE", "")
             End If
         Else
+            gDbSys.Close()
             Exit Function
         End If
 
@@ -254,6 +255,7 @@ Partial Public Class modEnvia
         ' run does not reuse it.
         If sMsgErro <> "" Then
             gFunGravaRegistro("cert", "", gnSeqEmp)
+            gDbSys.Close()
             gFunTransmiteCCe = False
             vMsgErro = "Erro na assinatura eletronica: " & sMsgErro
             vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)
@@ -264,10 +266,10 @@ Partial Public Class modEnvia
         '*******************************************************************************
         nRetIni = AssDig.Assinar(sStrCCe, "infEvento", x59)
         ' Only a zero return from Assinar writes the signed event and the batch file. Any other
-        ' value skips both writes.
+        ' value stops here with the signing error.
         If nRetIni = 0 Then
             ' idLote is 14 digits taken from the current clock.
-            nLote = Trim(Format(Now, "yyyyMMddhhmmss"))
+            nLote = Trim(Format(Now, "yyyyMMddHHmmss"))
 
             sArqLote = Trim(sChvAcesso) & Format(nSeqEvento, "00") & "-env-cce-lote.xml"
 
@@ -289,6 +291,11 @@ Partial Public Class modEnvia
             sw.Write(AssDig.XMLStringAssinado)
             sw.Write("</envEvento>")
             sw.Close()   'Fecha o arquivo
+        Else
+            gDbSys.Close()
+            gFunTransmiteCCe = False
+            vMsgErro = gFunMsgErro("Erro na assinatura eletronica do XML", mnTipAmb, vVerPro)
+            Exit Function
         End If
 
         'Valida o XML com esquema XSD
@@ -297,6 +304,7 @@ Partial Public Class modEnvia
         ' The schema check runs on the batch file before anything is sent. A failure returns False
         ' and nothing is transmitted.
         If Not mFunValidaXML(vsPath & "\Temporario\" & sArqLote, vsPathApp & "\" & vsArqSche) Then
+            gDbSys.Close()
             gFunTransmiteCCe = False
             vMsgErro = "Erro na validação do XML (" & vsArqSche & "): " & msErroStrCen
             vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)
@@ -439,6 +447,7 @@ Partial Public Class modEnvia
                             If Not mFunValidaXML(vsPath + "\Autorizados\" + sArqRetWS, vsPathApp & "\" & vsArqSche) Then
                                 MsgBox("Erro na validação do XML (" & vsArqSche & "): " & msErroStrCen)
                             End If
+                            gDbSys.Close()
 
 
                         End If

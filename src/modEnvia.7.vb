@@ -317,6 +317,7 @@ Partial Public Class modEnvia
 
                     If sMsgCertificado <> "" Then
                         gFunGravaRegistro("cert", "", gnSeqEmp)
+                        gDbSys.Close()
                         gFunCancelaNFeEve = False
                         vMsgErro = "Erro na assinatura eletronica: " & sMsgCertificado
                         vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)
@@ -324,11 +325,11 @@ Partial Public Class modEnvia
                     End If
 
                     ' Only a return of 0 writes the signed event and the lote file. Otherwise
-                    ' xInfEventoLote stays empty when validation runs.
+                    ' the signing error is returned.
                     nRetorno = xmlassinado.Assinar(vXMLenv, "infEvento", xCertificado)
                     If nRetorno = 0 Then
                         'GERAR LOTE COM INFEVENTO ASSINADO 
-                        vIDLote = Trim(Format(Now, "yyyyMMddhhmmss"))
+                        vIDLote = Trim(Format(Now, "yyyyMMddHHmmss"))
 
                         'MONTAR O NOME DO LOTE (XML) 
                         xInfEventoLote = Trim(vChaveAcesso) & Format(vSeqNumEve, "00") & "-evtCancNFe-lote.xml"
@@ -351,6 +352,11 @@ Partial Public Class modEnvia
                         arquivoLote.Write("</envEvento>")
                         arquivoLote.Close()
 
+                    Else
+                        gDbSys.Close()
+                        gFunCancelaNFeEve = False
+                        vMsgErro = gFunMsgErro("Erro na assinatura eletronica do XML", mnTipAmb, vVerPro)
+                        Exit Function
                     End If
                     '#########################################
                     'FIM DA ASSINATURA
@@ -362,6 +368,7 @@ Partial Public Class modEnvia
                     '# VALIDA LOTE DE ENVIO
                     '#########################
                     If Not mFunValidaXML(sDirTemp & "\Temporario\" & xInfEventoLote, sPath & "\" & sSchema) Then
+                        gDbSys.Close()
                         gFunCancelaNFeEve = False
                         vMsgErro = "Erro na validação do XML (" & sSchema & "): " & msErroStrCen
                         vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)

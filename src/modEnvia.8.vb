@@ -359,7 +359,6 @@ Partial Public Class modEnvia
 
                 lrMail.From = New System.Net.Mail.MailAddress(lsEmailFrom)
 
-                lrMail.To.Add(New System.Net.Mail.MailAddress(lsEMail))
                 lrMail.Subject = lsAssunto
                 lrMail.Body = lsMensagem
                 lrMail.Priority = System.Net.Mail.MailPriority.Normal
@@ -427,13 +426,15 @@ Partial Public Class modEnvia
 
                 lrSmtpClient.Host = lsSmtpServer
 
-                ' A failed send is shown and the loop moves on to the next address, so the other
-                ' recipients still get their mail.
+                ' A malformed address or a failed send is shown and the loop moves on to the next
+                ' address, so the other recipients still get their mail.
                 Try
+                    lrMail.To.Add(New System.Net.Mail.MailAddress(lsEMail))
                     lrSmtpClient.Send(lrMail)
                 Catch ex As Exception
                     MsgBox(ex.Message)
                 End Try
+                lrMail.Dispose()
 
                 lsEMail = gFunPegaPalDelimitado(lsEMailTMP, ";")
             End While
@@ -511,7 +512,6 @@ Partial Public Class modEnvia
 
                 lrMail.From = New System.Net.Mail.MailAddress(lsEmailFrom)
 
-                lrMail.To.Add(New System.Net.Mail.MailAddress(lsEMail))
                 lrMail.Subject = lsAssunto
                 lrMail.Body = lsMensagem
                 lrMail.Priority = System.Net.Mail.MailPriority.Normal
@@ -536,10 +536,12 @@ Partial Public Class modEnvia
                 lrSmtpClient.Host = lsSmtpServer
 
                 Try
+                    lrMail.To.Add(New System.Net.Mail.MailAddress(lsEMail))
                     lrSmtpClient.Send(lrMail)
                 Catch ex As Exception
                     MsgBox(ex.Message)
                 End Try
+                lrMail.Dispose()
 
                 lsEMail = gFunPegaPalDelimitado(lsEMailTMP, ";")
             End While

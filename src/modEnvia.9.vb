@@ -230,7 +230,6 @@ Partial Public Class modEnvia
 
             lsMsg.From = New System.Net.Mail.MailAddress(lsEMailFrom)
 
-            lsMsg.To.Add(New System.Net.Mail.MailAddress(lsEmail))
             lsMsg.Subject = lsSubject
             lsMsg.Body = lsBody
             lsMsg.Priority = System.Net.Mail.MailPriority.Normal
@@ -260,14 +259,16 @@ Partial Public Class modEnvia
 
             Emailclient.Host = lsSmtp
 
-            ' A failed send does not stop the loop, so the remaining addresses are still tried.
-            ' The function returns False if any send failed.
+            ' A malformed address or a failed send does not stop the loop, so the remaining
+            ' addresses are still tried. The function returns False if any of them failed.
             Try
+                lsMsg.To.Add(New System.Net.Mail.MailAddress(lsEmail))
                 Emailclient.Send(lsMsg)
             Catch ex As Exception
                 lbSenidoSucessoMail = False
                 MsgBox(ex.Message)
             End Try
+            lsMsg.Dispose()
 
 
             lsEmail = gFunPegaPalDelimitado(lsTo, ";")

@@ -61,6 +61,18 @@ Public Class EventTests
                    "xCorrecao", "Corrigir o peso bruto para 3,5 kg", "xCondUso", "A Carta de Correcao e disciplinada pelo paragrafo 1o-A do art. 7o do Convenio S/N", "dhEvento", Now)
             seqEve = CInt(Executa(cn, "SELECT MAX(SeqReg) FROM StMovNotaVdaEvento"))
         End Using
+
+        ' a certificate installed without its private key: the signing error is given
+        Process.Start(New ProcessStartInfo("openssl", "req -x509 -newkey rsa:2048 -nodes -days 30 -subj ""/CN=VALVORIO SEM CHAVE"" -keyout semchave.key -outform DER -out semchave.cer") With {.UseShellExecute = False}).WaitForExit()
+        Using st As New Security.Cryptography.X509Certificates.X509Store(Security.Cryptography.X509Certificates.StoreName.My, Security.Cryptography.X509Certificates.StoreLocation.CurrentUser)
+            st.Open(Security.Cryptography.X509Certificates.OpenFlags.ReadWrite)
+            st.Add(New Security.Cryptography.X509Certificates.X509Certificate2("semchave.cer"))
+        End Using
+        ValvoRio.gFunGravaRegistro("cert", "CN=VALVORIO SEM CHAVE", 1)
+        Assert.False(Roda(Function(m) m.gFunTransmiteCCe(Servidor, "dbcce", "sa", SenhaSa, seqEve, "1.0", msg, 1)))
+        Assert.Contains("Erro na assinatura eletronica", msg)
+
+        ValvoRio.gFunGravaRegistro("cert", "CN=VALVORIO TESTE", 1)
         Assert.True(Roda(Function(m) m.gFunTransmiteCCe(Servidor, "dbcce", "sa", SenhaSa, seqEve, "1.0", msg, 1)), msg)
         Assert.Contains("135-Evento registrado", msg)
         Using cn = Conecta("dbcce")

@@ -19,7 +19,8 @@ Public Class MailTests
         ConfiguraSmtp()
         Dim ch = Chave("dbmail")
         Roda(Function(m)
-                 m.mSubEnviaEmail("cliente1@dest.example;cliente2@dest.example", Servidor, "dbmail", "sa", SenhaSa, seq, 1)
+                 ' a malformed address in the list: the others still get their mail
+                 m.mSubEnviaEmail("cliente1@dest.example;sem-arroba;cliente2@dest.example", Servidor, "dbmail", "sa", SenhaSa, seq, 1)
                  Return True
              End Function)
         For Each d In {"cliente1@dest.example", "cliente2@dest.example"}
