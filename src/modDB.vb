@@ -381,9 +381,7 @@ Module modDB
          Call gSubExecutaSQL(gDbSys, vSQL)
          ' The new name takes slot i, where the search stopped, so the cache stays in order.
          ReDim Preserve gParametro(UBound(gParametro) + 1)
-         For vFlaAchei = UBound(gParametro) - 1 To i + 1 Step -1
-            gParametro(vFlaAchei) = gParametro(vFlaAchei - 1)
-         Next
+         Array.Copy(gParametro, i, gParametro, i + 1, UBound(gParametro) - 1 - i)
          gParametro(i).Parametro = UCase(Trim(vPalavra))
          gParametro(i).Valor = Trim(vDefault)
          gFunPegaParametro = vDefault
