@@ -64,9 +64,9 @@ Public Class EventTests
 
         ' a certificate installed without its private key: the signing error is given
         Process.Start(New ProcessStartInfo("openssl", "req -x509 -newkey rsa:2048 -nodes -days 30 -subj ""/CN=VALVORIO SEM CHAVE"" -keyout semchave.key -outform DER -out semchave.cer") With {.UseShellExecute = False}).WaitForExit()
-        Using st As New Security.Cryptography.X509Certificates.X509Store(Security.Cryptography.X509Certificates.StoreName.My, Security.Cryptography.X509Certificates.StoreLocation.CurrentUser)
-            st.Open(Security.Cryptography.X509Certificates.OpenFlags.ReadWrite)
-            st.Add(New Security.Cryptography.X509Certificates.X509Certificate2("semchave.cer"))
+        Using st As New X509Store(StoreName.My, StoreLocation.CurrentUser)
+            st.Open(OpenFlags.ReadWrite)
+            st.Add(New X509Certificate2("semchave.cer"))
         End Using
         ValvoRio.gFunGravaRegistro("cert", "CN=VALVORIO SEM CHAVE", 1)
         Assert.False(Roda(Function(m) m.gFunTransmiteCCe(Servidor, "dbcce", "sa", SenhaSa, seqEve, "1.0", msg, 1)))
