@@ -180,11 +180,11 @@ Imports System.Drawing.Printing
     Public Sub gWebGravaLog(ByVal vLog As String)
         'Loga no Web
         Dim myLog As New br.com.sydevik.www.validaempresa
-        Dim Vcnpj As Object = gFunGetmacAdress()
+        Dim WMacAddress As String = gFunGetMacAddress()
         Dim WMachine As String = System.Environment.MachineName
         Dim WOsVersion As String = System.Environment.OSVersion.Version.ToString()
         Try
-            myLog.gravalog(CStr(Vcnpj), "INSTALL", vLog, WOsVersion, WMachine)
+            myLog.gravalog(WMacAddress, "INSTALL", vLog, WOsVersion, WMachine)
         Catch ex As Exception
         End Try
         myLog = Nothing

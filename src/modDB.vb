@@ -26,7 +26,7 @@ Module modDB
    Public gServerName As String
    Public gsUserId As String
    Public gsSenhaUsuario As String
-   Public gDtabaseName As String
+   Public gDatabaseName As String
    Public gDataCorrente As Date
    Public gErroSQL As String
 
@@ -64,8 +64,6 @@ Module modDB
 
    End Function
    Public Function gSubOpenDataAdapter(ByVal vDbSys As SqlConnection, ByVal vSQL As String, ByRef vQuery As SqlDataAdapter) As Boolean
-
-      Dim vCommand As SqlCommand = Nothing
 
       gSubOpenDataAdapter = True
       Try
@@ -148,16 +146,16 @@ Module modDB
       vQuery = Nothing
       ' A name ending in MDF, in any case, attaches that database file. Any other name is used as
       ' a database on the server.
-      If UCase(Microsoft.VisualBasic.Right(gDtabaseName, 3)) = "MDF" Then
+      If UCase(Microsoft.VisualBasic.Right(gDatabaseName, 3)) = "MDF" Then
          gConnectSys = "Server=" & gServerName & ";" & _
                        "User ID=" & gsUserId & ";" & _
                        "Password=" & gsSenhaUsuario & ";" & _
-                       "AttachDbFilename=" & gDtabaseName & ""
+                       "AttachDbFilename=" & gDatabaseName & ""
       Else
          gConnectSys = "server=" & gServerName & ";" & _
                        "User ID=" & gsUserId & ";" & _
                        "Password=" & gsSenhaUsuario & ";" & _
-                       "database=" & gDtabaseName & ""
+                       "database=" & gDatabaseName & ""
       End If
 
       gSubAbreDatabase = True
@@ -176,8 +174,8 @@ Module modDB
 
       ' The registry key is the current directory, so each install folder keeps its own last
       ' database.
-      If gDtabaseName <> "" Then
-         SaveSetting("PCPMagic", vDir, "Database", gDtabaseName)
+      If gDatabaseName <> "" Then
+         SaveSetting("PCPMagic", vDir, "Database", gDatabaseName)
       End If
 
       vRet = WritePrivateProfileString("Database", "Server", gServerName, vDir & "\PCPMagic.ini")
@@ -213,7 +211,7 @@ Module modDB
    Public Sub gSubTrataVersao()
 
       Dim vSQL As String
-      Dim vCR As String = Chr(13) & Chr(10)
+      Dim vCR As String = vbCrLf
 
       ' Each insert runs only when its table is empty. That makes the step repeatable at every SA
       ' login. The group is seeded before the company row, whose SeqGrp is 1.
@@ -238,7 +236,7 @@ Module modDB
    Public Sub mSubVerificaHabilitacao()
 
       Dim vQuery As SqlDataReader
-      Dim vCR As String = Chr(13) & Chr(10)
+      Dim vCR As String = vbCrLf
       Dim vSQL As String
       Dim vPalavra As String = ""
 
@@ -587,7 +585,7 @@ Module modDB
       If gMacAddress = "" Then
          ' The MAC address and machine name are looked up once and reused by later calls. The web
          ' service call is synchronous.
-         gMacAddress = gFunGetmacAdress()
+         gMacAddress = gFunGetMacAddress()
       End If
 
       If gMachineName = "" Then
@@ -601,19 +599,19 @@ Module modDB
 
    End Sub
 
-   Public Function gFunGetmacAdress() As String
+   Public Function gFunGetMacAddress() As String
 
       Try
          Dim nics As NetworkInterface() = NetworkInterface.GetAllNetworkInterfaces()
          Dim nic As NetworkInterface = Nothing
-         Dim ll As String = ""
+         Dim vMac As String = ""
 
          ' Returns the first interface with a non-empty physical address, so the result follows
          ' enumeration order. If none is found or an error occurs, the result is Nothing.
          For Each nic In nics
-            ll = nic.GetPhysicalAddress.ToString
-            If ll <> "" Then
-               gFunGetmacAdress = ll
+            vMac = nic.GetPhysicalAddress.ToString
+            If vMac <> "" Then
+               gFunGetMacAddress = vMac
                Exit Function
             End If
          Next
@@ -697,7 +695,7 @@ Module modDB
 
    Public Sub mSubCriaXMLAut(ByVal vSeqReg As Integer, ByVal vNomArq As String)
 
-      Dim objReader As System.IO.StreamWriter
+      Dim objWriter As System.IO.StreamWriter
       Dim objData As SqlCommand
       Dim vXML As String
       Dim vSQL As String
@@ -719,9 +717,9 @@ Module modDB
          ' A missing row or a NULL column gives Nothing, and then no file is created.
          vXML = TryCast(vRet, String)
          If Not vXML Is Nothing Then
-            objReader = System.IO.File.CreateText(vNomArq)
-            objReader.Write(vXML)
-            objReader.Close()
+            objWriter = System.IO.File.CreateText(vNomArq)
+            objWriter.Write(vXML)
+            objWriter.Close()
          End If
 
          objData = Nothing

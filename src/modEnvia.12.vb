@@ -49,7 +49,7 @@ Partial Public Class modEnvia
         gsUserId = vLogin
         gServerName = vServer
         gsSenhaUsuario = vSenha
-        gDtabaseName = vDataBase
+        gDatabaseName = vDataBase
         gSubAbreDatabase()
 
         Dim oCmd As New SqlCommand

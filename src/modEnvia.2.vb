@@ -107,7 +107,7 @@ Partial Public Class modEnvia
     gsUserId = vLogin
     gServerName = vServer
     gsSenhaUsuario = vSenha
-    gDtabaseName = vDataBase
+    gDatabaseName = vDataBase
     gSubAbreDatabase()
 
 

@@ -48,7 +48,7 @@ Partial Public Class modEnvia
         gsUserId = vLogin
         gServerName = vServer
         gsSenhaUsuario = vSenha
-        gDtabaseName = vDataBase
+        gDatabaseName = vDataBase
         gSubAbreDatabase()
 
 
@@ -213,7 +213,7 @@ Partial Public Class modEnvia
             gsUserId = vLogin
             gServerName = vServer
             gsSenhaUsuario = vSenha
-            gDtabaseName = vDataBase
+            gDatabaseName = vDataBase
             gSubAbreDatabase()
 
             rsSQL = Nothing

@@ -82,7 +82,7 @@ Partial Public Class modEnvia
         gsUserId = vLogin
         gServerName = vServer
         gsSenhaUsuario = vSenha
-        gDtabaseName = vDataBase
+        gDatabaseName = vDataBase
         ' The connection globals must be assigned before the database is opened.
         gSubAbreDatabase()
         '*******************************************************************************

@@ -86,7 +86,7 @@ Partial Public Class modEnvia
         gsUserId = vLogin
         gServerName = vServer
         gsSenhaUsuario = vSenha
-        gDtabaseName = vDataBase
+        gDatabaseName = vDataBase
         ' The global connection settings must be filled before gSubAbreDatabase. Every query below
         ' goes through gDbSys.
         gSubAbreDatabase()

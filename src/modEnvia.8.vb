@@ -31,7 +31,7 @@ Partial Public Class modEnvia
         gsUserId = vLogin
         gServerName = vServer
         gsSenhaUsuario = vSenha
-        gDtabaseName = vDataBase
+        gDatabaseName = vDataBase
 
         gMargTop = Val(gFunPegaRegistro("MargTop", "0", 1))
         gMargEsq = Val(gFunPegaRegistro("MargEsq", "0", 1))
@@ -249,7 +249,7 @@ Partial Public Class modEnvia
         gsUserId = vLogin
         gServerName = vServer
         gsSenhaUsuario = vSenha
-        gDtabaseName = vDataBase
+        gDatabaseName = vDataBase
 
         gSubAbreDatabase()
 

@@ -48,7 +48,7 @@ Partial Public Class modEnvia
         gsUserId = vLogin
         gServerName = vServer
         gsSenhaUsuario = vSenha
-        gDtabaseName = vDataBase
+        gDatabaseName = vDataBase
 
         Dim vdlg As New frmImportaXML
         ' With a path, the import runs before the dialog opens, and the import button is hidden so

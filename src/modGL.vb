@@ -948,7 +948,6 @@ Module modGL
     ''' </summary>
     Public Function gFunGetPathName(ByVal vFile As String) As String
         Dim liCont As Long
-        Dim liCont2 As Integer = 0
         vFile = Trim(vFile)
         If InStr(vFile, "\") > 0 Or InStr(vFile, ":") > 0 Or InStr(vFile, "/") > 0 Then
             ' Scans from the right so that the last separator wins. The InStr test above

@@ -30,7 +30,7 @@ Public Module Db
             Next
         End Using
         ValvoRio.gServerName = Servidor
-        ValvoRio.gDtabaseName = vNome
+        ValvoRio.gDatabaseName = vNome
         ValvoRio.gsUserId = "sa"
         ValvoRio.gsSenhaUsuario = SenhaSa
         Return vNome
