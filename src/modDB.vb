@@ -508,7 +508,6 @@ Module modDB
    Public Function gFunInsertUpdate2(ByVal vsTexto As String, ByVal vUpdate As Integer) As String
 
       Dim i As Integer
-      Dim vCont As Integer
       Dim vCampo() As String
       Dim vValor() As String
       Dim vTexto As String
