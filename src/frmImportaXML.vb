@@ -36,20 +36,17 @@ Public Class frmImportaXML
         Dim vXmlDoc As Xml.XmlDocument
         Dim vNode As Xml.XmlNode
         Dim vNodeTmp As Xml.XmlNode
-        Dim vFlaPassou As Boolean
-        Dim vCodCFOP As String
         Dim vSeqReg As Integer = 0
         Dim vSQL As String
         Dim vDbRs As SqlClient.SqlDataReader = Nothing
         Dim vResp As Integer
         Dim vChaAce As String
         Dim vVerXML As String
-        Dim vlista As String = ""
+        Dim vArquivo As String = ""
 
         'inicialização de variaveis
         vSQL = ""
         vSeqReg = 0
-        vFlaPassou = False
 
         ' Both lists are cleared so that a new scan replaces the previous results.
         Me.lstArquivosInv.Items.Clear()
@@ -79,8 +76,8 @@ Public Class frmImportaXML
         ' Dir with a pattern starts the enumeration; each Dir() without arguments returns the next
         ' name, or "" when none are left. Another patterned Dir call inside this loop would
         ' restart it.
-        vlista = Dir(Me.mnPath & "\*.xml")
-        If vlista = "" Then
+        vArquivo = Dir(Me.mnPath & "\*.xml")
+        If vArquivo = "" Then
             MsgBox("Não foi encontrado arquivo NFe")
             Exit Sub
         End If
@@ -89,18 +86,17 @@ Public Class frmImportaXML
         Me.lstArquivos.Enabled = False
         Me.chkCheckAll.Enabled = False
 
-        While vlista <> ""
+        While vArquivo <> ""
             vXmlDoc = New Xml.XmlDocument
             ' Keeps Load from fetching DTDs or other external resources the file refers to.
             vXmlDoc.XmlResolver = Nothing
-            Dim vVeriaveltmp As String
+            Dim vArqXSD As String
 
             vVlrProd = 0
             vSerie = ""
             vNumNota = ""
             vDataEmi = ""
             vNomCliXML = ""
-            vCodCFOP = ""
 
             ' Reset on every pass. For a file with no infNFe element, the attribute read below
             ' fails and is skipped under On Error Resume Next. vChaAce then keeps this empty value
@@ -118,13 +114,13 @@ Public Class frmImportaXML
             ' have set.
             On Error Resume Next
 
-            vXmlDoc.Load(Me.mnPath & "\" & vlista)
+            vXmlDoc.Load(Me.mnPath & "\" & vArquivo)
 
             If Err.Number <> 0 Then
                 Dim vLstItem As New ListViewItem
                 Dim vLstItemSub As ListViewItem.ListViewSubItem
 
-                vLstItem.Text = vlista
+                vLstItem.Text = vArquivo
 
                 vLstItemSub = New ListViewItem.ListViewSubItem
                 vLstItemSub.Text = Err.Description
@@ -141,23 +137,23 @@ Public Class frmImportaXML
                     ' Version "2.00" selects the v2.00 schema; any other versao, including none,
                     ' falls back to the 1.10 schema.
                     If vVerXML = "2.00" Then
-                        vVeriaveltmp = "schemas\v2.00\procNFe_v2.00.xsd"
+                        vArqXSD = "schemas\v2.00\procNFe_v2.00.xsd"
                     Else
-                        vVeriaveltmp = "schemas\procNFe_v1.10.xsd"
+                        vArqXSD = "schemas\procNFe_v1.10.xsd"
                     End If
 
                     ' The procNFe schema covers the invoice together with its authorization
                     ' protocol, so a file that does not validate against it is rejected. The
                     ' schema message is shown when validation produced one, otherwise the generic
                     ' "no authorization" text.
-                    If mFunValidaXML(Me.mnPath & "\" & vlista, vPath & "\" & vVeriaveltmp) Then
+                    If mFunValidaXML(Me.mnPath & "\" & vArquivo, vPath & "\" & vArqXSD) Then
                         vResp = 2
                     End If
                     If vResp = 0 Then
                         Dim vLstItem As New ListViewItem
                         Dim vLstItemSub As ListViewItem.ListViewSubItem
 
-                        vLstItem.Text = vlista
+                        vLstItem.Text = vArquivo
 
                         vLstItemSub = New ListViewItem.ListViewSubItem
                         If msErroStrCen <> "" Then
@@ -245,7 +241,6 @@ Public Class frmImportaXML
                                 vSerie = gFunRetText(vNode, "serie")
                                 vNumNota = gFunRetText(vNode, "nNF")
                                 vDataEmi = gFunRetText(vNode, "dEmi")
-                                vCodCFOP = gFunRetText(vNode, "cNF")
 
                                 vNode = vXmlDoc.GetElementsByTagName("dest").Item(0)
 
@@ -261,8 +256,8 @@ Public Class frmImportaXML
                                 Dim vLstItem As New ListViewItem
                                 Dim vLstItemSub As ListViewItem.ListViewSubItem
 
-                                vLstItem.Text = vlista
-                                vLstItem.Tag = vlista
+                                vLstItem.Text = vArquivo
+                                vLstItem.Tag = vArquivo
 
                                 vLstItemSub = New ListViewItem.ListViewSubItem
                                 If vResp = 1 Then
@@ -327,7 +322,7 @@ Public Class frmImportaXML
                                     Dim vLstItem As New ListViewItem
                                     Dim vLstItemSub As ListViewItem.ListViewSubItem
 
-                                    vLstItem.Text = vlista
+                                    vLstItem.Text = vArquivo
 
                                     vLstItemSub = New ListViewItem.ListViewSubItem
                                     vLstItemSub.Text = "NFe não foi emitido em produção"
@@ -340,7 +335,7 @@ Public Class frmImportaXML
                                     Dim vLstItem As New ListViewItem
                                     Dim vLstItemSub As ListViewItem.ListViewSubItem
 
-                                    vLstItem.Text = vlista
+                                    vLstItem.Text = vArquivo
 
                                     vLstItemSub = New ListViewItem.ListViewSubItem
                                     vLstItemSub.Text = "Ja existe na Base de dados"
@@ -356,7 +351,7 @@ Public Class frmImportaXML
                             Dim vLstItem As New ListViewItem
                             Dim vLstItemSub As ListViewItem.ListViewSubItem
 
-                            vLstItem.Text = vlista
+                            vLstItem.Text = vArquivo
 
                             vLstItemSub = New ListViewItem.ListViewSubItem
                             vLstItemSub.Text = "CNPJ Divergente do CNPJ do Emissor"
@@ -371,7 +366,7 @@ Public Class frmImportaXML
                     Dim vLstItem As New ListViewItem
                     Dim vLstItemSub As ListViewItem.ListViewSubItem
 
-                    vLstItem.Text = vlista
+                    vLstItem.Text = vArquivo
 
                     vLstItemSub = New ListViewItem.ListViewSubItem
                     vLstItemSub.Text = "Não é uma NFe"
@@ -385,15 +380,15 @@ Public Class frmImportaXML
             vXmlDoc = Nothing
             System.Windows.Forms.Application.DoEvents()
 
-            vlista = Dir()
+            vArquivo = Dir()
         End While
 
         ' Second pass over the same folder, now keyed on the infCanc element. Invoice files have
         ' none, so the failing attribute read is skipped, their key stays empty and they are
         ' ignored here.
-        vlista = Dir(Me.mnPath & "\*.xml")
-        While vlista <> ""
-            Dim vVeriaveltmp As String
+        vArquivo = Dir(Me.mnPath & "\*.xml")
+        While vArquivo <> ""
+            Dim vArqXSD As String
 
             vXmlDoc = New Xml.XmlDocument
             vXmlDoc.XmlResolver = Nothing
@@ -403,7 +398,7 @@ Public Class frmImportaXML
             vTipoAmbXML = 0
 
             On Error Resume Next
-            vXmlDoc.Load(Me.mnPath & "\" & vlista)
+            vXmlDoc.Load(Me.mnPath & "\" & vArquivo)
 
             If Err.Number = 0 Then
                 vNodeTmp = vXmlDoc.GetElementsByTagName("infCanc").Item(0)
@@ -417,25 +412,25 @@ Public Class frmImportaXML
                     ' As for invoices: "2.00" picks the v2.00 schemas, and anything else the 1.07
                     ' ones.
                     If vVerXML = "2.00" Then
-                        vVeriaveltmp = "schemas\v2.00\procCancNFe_v2.00.xsd"
+                        vArqXSD = "schemas\v2.00\procCancNFe_v2.00.xsd"
                     Else
-                        vVeriaveltmp = "schemas\procCancNFe_v1.07.xsd"
+                        vArqXSD = "schemas\procCancNFe_v1.07.xsd"
                     End If
                     ' A file passes if it validates against the processed cancellation schema or,
                     ' failing that, the plain one. Which one matched does not affect what follows,
                     ' since the database check below overwrites vResp.
-                    If mFunValidaXML(Me.mnPath & "\" & vlista, vPath & "\" & vVeriaveltmp) Then
+                    If mFunValidaXML(Me.mnPath & "\" & vArquivo, vPath & "\" & vArqXSD) Then
                         vResp = 2
                     End If
 
                     If vResp = 0 Then
                         If vVerXML = "2.00" Then
-                            vVeriaveltmp = "schemas\v2.00\cancNFe_v2.00.xsd"
+                            vArqXSD = "schemas\v2.00\cancNFe_v2.00.xsd"
                         Else
-                            vVeriaveltmp = "schemas\cancNFe_v1.07.xsd"
+                            vArqXSD = "schemas\cancNFe_v1.07.xsd"
                         End If
                         vResp = 0
-                        If mFunValidaXML(Me.mnPath & "\" & vlista, vPath & "\" & vVeriaveltmp) Then
+                        If mFunValidaXML(Me.mnPath & "\" & vArquivo, vPath & "\" & vArqXSD) Then
                             vResp = 1
                         End If
                     End If
@@ -482,8 +477,8 @@ Public Class frmImportaXML
                                 Dim vLstItem As New ListViewItem
                                 Dim vLstItemSub As ListViewItem.ListViewSubItem
 
-                                vLstItem.Text = vlista
-                                vLstItem.Tag = vlista
+                                vLstItem.Text = vArquivo
+                                vLstItem.Tag = vArquivo
 
 
                                 vLstItemSub = New ListViewItem.ListViewSubItem
@@ -535,7 +530,7 @@ Public Class frmImportaXML
                                     Dim vLstItem As New ListViewItem
                                     Dim vLstItemSub As ListViewItem.ListViewSubItem
 
-                                    vLstItem.Text = vlista
+                                    vLstItem.Text = vArquivo
 
                                     vLstItemSub = New ListViewItem.ListViewSubItem
                                     vLstItemSub.Text = "Ja existe na Base de dados"
@@ -548,7 +543,7 @@ Public Class frmImportaXML
                             Dim vLstItem As New ListViewItem
                             Dim vLstItemSub As ListViewItem.ListViewSubItem
 
-                            vLstItem.Text = vlista
+                            vLstItem.Text = vArquivo
 
                             vLstItemSub = New ListViewItem.ListViewSubItem
                             vLstItemSub.Text = "CNPJ Divergente do CNPJ do Emissor"
@@ -562,7 +557,7 @@ Public Class frmImportaXML
 
             End If
             System.Windows.Forms.Application.DoEvents()
-            vlista = Dir()
+            vArquivo = Dir()
         End While
 
         'Botoes
@@ -702,16 +697,16 @@ Public Class frmImportaXML
     ''' </summary>
     Public Function mFunValidaXML(ByVal vNomArqXML As String, ByVal vNomArqXSD As String) As Boolean
         Dim vDocument As New Xml.XmlDocument
-        Dim vSchema As Xml.Schema.ValidationEventHandler
+        Dim vHandler As Xml.Schema.ValidationEventHandler
         vDocument.XmlResolver = Nothing
         vDocument.Load(vNomArqXML)
         vDocument.Schemas.Add("http://www.portalfiscal.inf.br/nfe", vNomArqXSD)
-        vSchema = New Xml.Schema.ValidationEventHandler(AddressOf ValidationEventHandler)
+        vHandler = New Xml.Schema.ValidationEventHandler(AddressOf ValidationEventHandler)
 
         mbErrCen = False
         msErroStrCen = ""
         On Error Resume Next
-        vDocument.Validate(vSchema)
+        vDocument.Validate(vHandler)
         ' An exception from Validate itself also counts as invalid, and its text becomes the
         ' message.
         If Err.Number <> 0 Then
@@ -778,7 +773,7 @@ Public Class frmImportaXML
 
         Dim vDbRs As SqlClient.SqlDataReader = Nothing
         Dim vXMLDoc As New Xml.XmlDocument
-        Dim vTipoAmb As Integer, vCNPJCPFCliXML As String, vNomCliXML As String, vVerXML As String
+        Dim vAcao As Integer, vCNPJCPFCliXML As String, vNomCliXML As String, vVerXML As String
         Dim vTipCliXML As Integer
         Dim vCodMov As Integer, vSeqReg As Integer
         Dim vChaAce As String
@@ -819,7 +814,7 @@ Public Class frmImportaXML
                 ' the folder that was scanned.
                 vArquivo = Me.lstArquivos.Items(vContImp).Tag
                 ' Holds the action code from the hidden column: 1, 3, 9, or 99 once handled.
-                vTipoAmb = Val(Me.lstArquivos.Items(vContImp).SubItems(8).Text)
+                vAcao = Val(Me.lstArquivos.Items(vContImp).SubItems(8).Text)
                 ' Empty for cancellation rows, which Val turns into 0.
                 vSeqReg = Val(Me.lstArquivos.Items(vContImp).SubItems(9).Text)
                 vSQL = ""
@@ -829,7 +824,7 @@ Public Class frmImportaXML
                 vXMLDoc.XmlResolver = Nothing
                 vXMLDoc.Load(Me.mnPath & "\" & vArquivo)
 
-                If vTipoAmb = 1 Then
+                If vAcao = 1 Then
                     Me.lstArquivos.Items(vContImp).SubItems(1).Text = "Incluindo"
 
                     vChaAce = ""
@@ -1663,7 +1658,7 @@ Public Class frmImportaXML
                     Me.lstArquivos.Items(vContImp).SubItems(8).Text = 99
                     System.Windows.Forms.Application.DoEvents()
 
-                ElseIf vTipoAmb = 3 Then
+                ElseIf vAcao = 3 Then
 
                     ' Action 3 only stores the authorized file against the SeqReg found during the
                     ' scan; no table row is inserted.
@@ -1675,7 +1670,7 @@ Public Class frmImportaXML
                     Me.lstArquivos.Items(vContImp).SubItems(8).Text = 99
                     System.Windows.Forms.Application.DoEvents()
 
-                ElseIf vTipoAmb = 9 Then
+                ElseIf vAcao = 9 Then
 
                     vChaAce = ""
                     vNode = vXMLDoc.GetElementsByTagName("infCanc").Item(0)
