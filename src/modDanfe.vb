@@ -66,7 +66,7 @@ Module modDanfe
 	''' page and vFlaImp = 1 selects the seven-column totals row. vFlaImpCCe lays out a correction
 	''' letter in place of the invoice blocks.
 	''' </summary>
-	Public Sub gSubmImprimeMascaraDanfe(ByVal e As System.Drawing.Printing.PrintPageEventArgs, ByVal vFlaPagAdi As Boolean, ByVal vFlaImp As Integer, Optional ByVal vFlaImpCCe As Boolean = False)
+	Public Sub gSubImprimeMascaraDanfe(ByVal e As System.Drawing.Printing.PrintPageEventArgs, ByVal vFlaPagAdi As Boolean, ByVal vFlaImp As Integer, Optional ByVal vFlaImpCCe As Boolean = False)
 		'******************************************************************************
 		'** Está função imprime a mascara
 		'******************************************************************************
@@ -93,7 +93,7 @@ Module modDanfe
 		Dim vAltPagImpresso As Single
 		Dim vRegLog As SqlClient.SqlDataReader
 		
-		Dim argpTexto As String
+		Dim vTexto As String
 		Dim yBottomQuadProd As Single
 		
 		vRazSoc = ""
@@ -143,35 +143,30 @@ Module modDanfe
 			' skipped even if mnContig or mnContig2 is set.
 			If gParImpRasc Then
 				vPrtFon = New System.Drawing.Font("Arial",35,FontStyle.Bold)
-				argpTexto = "RASCUNHO"
 				vPrtPnt.Y = lPagIni + vLinMarca * gCen2Pix
 				vPrtPnt.X = lXPagIni + 0.25 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.LightGray, "C", e, False)
+				gfunPrintTexto("RASCUNHO", vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.LightGray, "C", e, False)
 				vLinMarca = vLinMarca + 1.5
 				vPrtFon = New System.Drawing.Font("Arial",35,FontStyle.Bold)
-				argpTexto = "Formulário sem valor Fiscal"
 				vPrtPnt.Y = lPagIni + vLinMarca * gCen2Pix
 				vPrtPnt.X = lXPagIni + 0.25 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.LightGray, "C", e, False)
+				gfunPrintTexto("Formulário sem valor Fiscal", vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.LightGray, "C", e, False)
 				vLinMarca = vLinMarca + 1.5
 			ElseIf mnContig Or mnContig2 Then 
 				vPrtFon = New System.Drawing.Font("Arial",35,FontStyle.Bold)
-				argpTexto = "DANFE em Contigência"
 				vPrtPnt.Y = lPagIni + vLinMarca * gCen2Pix
 				vPrtPnt.X = lXPagIni + 0.25 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.LightGray, "C", e, False)
+				gfunPrintTexto("DANFE em Contigência", vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.LightGray, "C", e, False)
 				vLinMarca = vLinMarca + 1.5
 				vPrtFon = New System.Drawing.Font("Arial",35,FontStyle.Bold)
-				argpTexto = "Impresso em decorrência"
 				vPrtPnt.Y = lPagIni + vLinMarca * gCen2Pix
 				vPrtPnt.X = lXPagIni + 0.25 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.LightGray, "C", e, False)
+				gfunPrintTexto("Impresso em decorrência", vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.LightGray, "C", e, False)
 				vLinMarca = vLinMarca + 1.5
 				vPrtFon = New System.Drawing.Font("Arial",35,FontStyle.Bold)
-				argpTexto = "de problemas têcnicos"
 				vPrtPnt.Y = lPagIni + vLinMarca * gCen2Pix
 				vPrtPnt.X = lXPagIni + 0.25 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.LightGray, "C", e, False)
+				gfunPrintTexto("de problemas têcnicos", vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.LightGray, "C", e, False)
 				vLinMarca = vLinMarca + 1.5
 				If mnContig2 Then
 					vPrtFon = New System.Drawing.Font("Arial",20,FontStyle.Bold)
@@ -179,10 +174,9 @@ Module modDanfe
 					' day/month/year, and 12-19 is appended as the time, so the value must follow
 					' that fixed year-month-day-time layout. On a shorter string Mid returns short
 					' or empty pieces rather than failing.
-					argpTexto = msContxJust & " " & Mid(msContdhCont, 9, 2) & "/" & Mid(msContdhCont, 6, 2) & "/" & Mid(msContdhCont, 1, 4) & " " & Mid(msContdhCont, 12, 8)
 					vPrtPnt.Y = lPagIni + vLinMarca * gCen2Pix
 					vPrtPnt.X = lXPagIni + 0.25 * gCen2Pix
-					gfunPrintTexto(argpTexto, vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.LightGray, "C", e, False)
+					gfunPrintTexto(msContxJust & " " & Mid(msContdhCont, 9, 2) & "/" & Mid(msContdhCont, 6, 2) & "/" & Mid(msContdhCont, 1, 4) & " " & Mid(msContdhCont, 12, 8), vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.LightGray, "C", e, False)
 					vLinMarca = vLinMarca + 1.6
 				End If 
 			End If 
@@ -197,10 +191,9 @@ Module modDanfe
 					vLinMarca = vLinMarca + 3
 					vPrtFon = New System.Drawing.Font("Arial",45,FontStyle.Bold)
 				End If 
-				argpTexto = "SEM VALOR FISCAL"
 				vPrtPnt.Y = lPagIni + vLinMarca * gCen2Pix
 				vPrtPnt.X = lXPagIni + 0.25 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.LightGray, "C", e, False)
+				gfunPrintTexto("SEM VALOR FISCAL", vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.LightGray, "C", e, False)
 			End If 
 		End If 
 		
@@ -285,42 +278,36 @@ Module modDanfe
 				' The company name is printed in both stubs with a width of 9.4, which fits inside
 				' one stub, in a 5-point font.
 				vPrtFon = New System.Drawing.Font("Arial",5,FontStyle.Regular)
-				argpTexto = "RECEBEMOS DE " & vRazSoc & " OS PRODUTOS E/OU SERVIÇOS CONSTANTES NA NOTA FISCAL ELETRÔNICA INDICADO AO LADO"
+				vTexto = "RECEBEMOS DE " & vRazSoc & " OS PRODUTOS E/OU SERVIÇOS CONSTANTES NA NOTA FISCAL ELETRÔNICA INDICADO AO LADO"
 				vPrtPnt.Y = lPagIni + (0.45 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + (0.27 * gCen2Pix)
-				gfunPrintTexto(argpTexto, vPrtPnt, 9.4 * gCen2Pix, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto(vTexto, vPrtPnt, 9.4 * gCen2Pix, vPrtFon, Brushes.Black, "L", e, False)
 				vPrtPnt.Y = lPagIni + (0.45 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + (10.32 * gCen2Pix)
-				gfunPrintTexto(argpTexto, vPrtPnt, 9.4 * gCen2Pix, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto(vTexto, vPrtPnt, 9.4 * gCen2Pix, vPrtFon, Brushes.Black, "L", e, False)
 				vPrtFon = New System.Drawing.Font("Arial",5,FontStyle.Regular)
-				argpTexto = "DATA DE RECEBIMENTO"
 				vPrtPnt.Y = lPagIni + (1.05 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + (0.28 * gCen2Pix)
 				' 600 is passed to gfunPrintTexto as it is, not multiplied by gCen2Pix like the
 				' other widths.
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
-				argpTexto = "DATA DE RECEBIMENTO"
+				gfunPrintTexto("DATA DE RECEBIMENTO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				vPrtPnt.Y = lPagIni + (1.05 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + (10.35 * gCen2Pix)
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
-				argpTexto = "IDENTIFICAÇÃO E ASSINATURA DO RECEBEDOR"
+				gfunPrintTexto("DATA DE RECEBIMENTO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				vPrtPnt.Y = lPagIni + (1.05 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + (2.78 * gCen2Pix)
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
-				argpTexto = "IDENTIFICAÇÃO - EXCLUSIVO TRANSPORTADORA"
+				gfunPrintTexto("IDENTIFICAÇÃO E ASSINATURA DO RECEBEDOR", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				vPrtPnt.Y = lPagIni + (1.05 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + (12.83 * gCen2Pix)
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
-				argpTexto = "NF-e"
+				gfunPrintTexto("IDENTIFICAÇÃO - EXCLUSIVO TRANSPORTADORA", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				vPrtPnt.Y = lPagIni + (1.05 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + (8.05 * gCen2Pix)
 				' The width passed here, 2, equals the NF-e box from 8.05 to 10.05, and from 18.1
 				' to 20.1 in the second stub.
-				gfunPrintTexto(argpTexto, vPrtPnt, 2 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
-				argpTexto = "NF-e"
+				gfunPrintTexto("NF-e", vPrtPnt, 2 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
 				vPrtPnt.Y = lPagIni + (1.05 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + (18.1 * gCen2Pix)
-				gfunPrintTexto(argpTexto, vPrtPnt, 2 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
+				gfunPrintTexto("NF-e", vPrtPnt, 2 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
 			Else
 				lYPrinted = lPagIni + 0.42 * gCen2Pix
 				lXIniPrint = lXPagIni + 0.25 * gCen2Pix
@@ -358,46 +345,38 @@ Module modDanfe
 				e.Graphics.DrawLine(lPenImp, lXIniPrint, lYPrinted, lXIniPrint, lYFinPrint)
 				
 				vPrtFon = New System.Drawing.Font("Arial",5,FontStyle.Regular)
-				argpTexto = "RECEBEMOS DE " & vRazSoc & " OS PRODUTOS E/OU SERVIÇOS CONSTANTES NA NOTA FISCAL ELETRÔNICA INDICADO AO LADO"
 				vPrtPnt.Y = lPagIni + (0.45 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + (0.28 * gCen2Pix)
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
-				argpTexto = "DATA DE RECEBIMENTO"
+				gfunPrintTexto("RECEBEMOS DE " & vRazSoc & " OS PRODUTOS E/OU SERVIÇOS CONSTANTES NA NOTA FISCAL ELETRÔNICA INDICADO AO LADO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				vPrtPnt.Y = lPagIni + (1.3 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + (0.28 * gCen2Pix)
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
-				argpTexto = "IDENTIFICAÇÃO E ASSINATURA DO RECEBEDOR"
+				gfunPrintTexto("DATA DE RECEBIMENTO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				vPrtPnt.Y = lPagIni + (1.3 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + (4.13 * gCen2Pix)
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("IDENTIFICAÇÃO E ASSINATURA DO RECEBEDOR", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				vPrtFon = New System.Drawing.Font("Arial",8,FontStyle.Bold)
-				argpTexto = "NF-e"
 				vPrtPnt.Y = lPagIni + (0.45 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + (16.1 * gCen2Pix)
-				gfunPrintTexto(argpTexto, vPrtPnt, 4.5 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
-				argpTexto = "N°"
+				gfunPrintTexto("NF-e", vPrtPnt, 4.5 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
 				vPrtPnt.Y = lPagIni + (0.9 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + (16.1 * gCen2Pix)
-				gfunPrintTexto(argpTexto, vPrtPnt, 4.5 * gCen2Pix, vPrtFon, Brushes.Black, "L", e, False)
-				argpTexto = "SÉRIE:"
+				gfunPrintTexto("N°", vPrtPnt, 4.5 * gCen2Pix, vPrtFon, Brushes.Black, "L", e, False)
 				vPrtPnt.Y = lPagIni + (1.4 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + (16.1 * gCen2Pix)
-				gfunPrintTexto(argpTexto, vPrtPnt, 4.5 * gCen2Pix, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("SÉRIE:", vPrtPnt, 4.5 * gCen2Pix, vPrtFon, Brushes.Black, "L", e, False)
 			End If 
-			' argvalue29 refers to the same Pen object as lPenDot_Renamed, so setting DashPattern
-			' on it changes the pen used for the cut line. GDI+ measures the 3 and 4 in pen
-			' widths, so at width 1 the line has 3-unit dashes and 4-unit gaps.
-			Dim lPenDot_Renamed As New Pen(Color.FromArgb(255, 0, 0, 0), 1)
-			lPenDot_Renamed.DashStyle = System.Drawing.Drawing2D.DashStyle.Custom
-			Dim argvalue29 As System.Drawing.Pen = lPenDot_Renamed
-			argvalue29.DashPattern = New Single(){3, 4}
+			' GDI+ measures the 3 and 4 of the cut line's DashPattern in pen widths, so at width 1
+			' the line has 3-unit dashes and 4-unit gaps.
+			Dim lPenDot As New Pen(Color.FromArgb(255, 0, 0, 0), 1)
+			lPenDot.DashStyle = System.Drawing.Drawing2D.DashStyle.Custom
+			lPenDot.DashPattern = New Single(){3, 4}
 			
 			' The cut line at 2.33 sits between the stub bottom (2.12) and the issuer block top
 			' (2.54).
 			lYPrinted = lPagIni + (2.33 * gCen2Pix)
 			lXIniPrint = lXPagIni + (0.25 * gCen2Pix)
 			lXFinPrint = lXPagIni + 20.1 * gCen2Pix
-			e.Graphics.DrawLine(lPenDot_Renamed, lXIniPrint, lYPrinted, lXFinPrint, lYPrinted)
+			e.Graphics.DrawLine(lPenDot, lXIniPrint, lYPrinted, lXFinPrint, lYPrinted)
 		End If 
 		' From here to the CNPJ caption, the issuer block is drawn on every page, including
 		' additional pages and correction letters.
@@ -489,90 +468,76 @@ Module modDanfe
 		' caption and the protocol caption. The frames around them are still drawn.
 		If Not gParImpRasc Then
 			vPrtFon = New System.Drawing.Font("Arial",8,FontStyle.Bold)
-			argpTexto = "DANFE"
 			vPrtPnt.Y = lPagIni + (2.57 * gCen2Pix)
 			vPrtPnt.X = lXPagIni + 9.75 * gCen2Pix
-			gfunPrintTexto(argpTexto, vPrtPnt, 2.5 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
+			gfunPrintTexto("DANFE", vPrtPnt, 2.5 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
 		End If 
 		
 		vPrtFon = New System.Drawing.Font("Arial",10,FontStyle.Bold)
-		argpTexto = "N°"
 		vPrtPnt.Y = lPagIni + (5.2 * gCen2Pix)
 		vPrtPnt.X = lXPagIni + 9.75 * gCen2Pix
-		gfunPrintTexto(argpTexto, vPrtPnt, 2.5 * gCen2Pix, vPrtFon, Brushes.Black, "L", e, False)
+		gfunPrintTexto("N°", vPrtPnt, 2.5 * gCen2Pix, vPrtFon, Brushes.Black, "L", e, False)
 		
 		If Not gParImpRasc Then
 			vPrtFon = New System.Drawing.Font("Arial",6,FontStyle.Bold)
-			argpTexto = "DOCUMENTO AUXILIAR"
 			vPrtPnt.Y = lPagIni + (3.07 * gCen2Pix)
 			vPrtPnt.X = lXPagIni + 9.72 * gCen2Pix
-			gfunPrintTexto(argpTexto, vPrtPnt, 2.7 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
-			argpTexto = "DA NOTA FISCAL"
+			gfunPrintTexto("DOCUMENTO AUXILIAR", vPrtPnt, 2.7 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
 			vPrtPnt.Y = lPagIni + (3.32 * gCen2Pix)
 			vPrtPnt.X = lXPagIni + 9.72 * gCen2Pix
-			gfunPrintTexto(argpTexto, vPrtPnt, 2.7 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
-			argpTexto = "ELETRÔNICA"
+			gfunPrintTexto("DA NOTA FISCAL", vPrtPnt, 2.7 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
 			vPrtPnt.Y = lPagIni + (3.57 * gCen2Pix)
 			vPrtPnt.X = lXPagIni + 9.72 * gCen2Pix
-			gfunPrintTexto(argpTexto, vPrtPnt, 2.7 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
+			gfunPrintTexto("ELETRÔNICA", vPrtPnt, 2.7 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
 		End If
 		
 		vPrtFon = New System.Drawing.Font("Arial",6,FontStyle.Regular)
-		argpTexto = "0 - ENTRADA"
 		vPrtPnt.Y = lPagIni + (4.17 * gCen2Pix)
 		vPrtPnt.X = lXPagIni + 9.9 * gCen2Pix
-		gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
-		argpTexto = "1 - SAÍDA"
+		gfunPrintTexto("0 - ENTRADA", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 		vPrtPnt.Y = lPagIni + (4.5 * gCen2Pix)
 		vPrtPnt.X = lXPagIni + 9.9 * gCen2Pix
-		gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
-		argpTexto = "SERIE"
+		gfunPrintTexto("1 - SAÍDA", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 		vPrtPnt.Y = lPagIni + (5.7 * gCen2Pix)
 		vPrtPnt.X = lXPagIni + 9.75 * gCen2Pix
-		gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
-		argpTexto = "FOLHA"
+		gfunPrintTexto("SERIE", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 		vPrtPnt.Y = lPagIni + (6.05 * gCen2Pix)
 		vPrtPnt.X = lXPagIni + 9.75 * gCen2Pix
-		gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+		gfunPrintTexto("FOLHA", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 		
 		If Not gParImpRasc Then
-			argpTexto = "CHAVE DE ACESSO"
 			vPrtPnt.Y = lPagIni + (4.05 * gCen2Pix)
 			vPrtPnt.X = lXPagIni + 12.32 * gCen2Pix
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("CHAVE DE ACESSO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 		End If
 		
 		vPrtFon = New System.Drawing.Font("Arial",5,FontStyle.Regular)
-		argpTexto = "NATUREZA DA OPERAÇÃO"
 		vPrtPnt.Y = lPagIni + (6.49 * gCen2Pix)
 		vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-		gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+		gfunPrintTexto("NATUREZA DA OPERAÇÃO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 		
 		If Not gParImpRasc Then
 			' In contingency, the box right of 12.29 in the nature-of-operation row is captioned
 			' DADOS DA NF-e instead of the authorization protocol.
 			If mnContig Then
-				argpTexto = "DADOS DA NF-e"
+				vTexto = "DADOS DA NF-e"
 			Else
-				argpTexto = "PROTOCOLO DE AUTORIZAÇÃO DE USO"
+				vTexto = "PROTOCOLO DE AUTORIZAÇÃO DE USO"
 			End If
 			vPrtPnt.Y = lPagIni + (6.49 * gCen2Pix)
 			vPrtPnt.X = lXPagIni + 12.32 * gCen2Pix
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto(vTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 		End If
 		
-		argpTexto = "INSCRIÇÃO ESTADUAL"
 		vPrtPnt.Y = lPagIni + (7.34 * gCen2Pix)
 		vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-		gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
-		argpTexto = "INSCRIÇÃO ESTADUAL DO SUBST.TRIBUT."
+		gfunPrintTexto("INSCRIÇÃO ESTADUAL", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 		vPrtPnt.Y = lPagIni + (7.34 * gCen2Pix)
 		vPrtPnt.X = lXPagIni + 7.14 * gCen2Pix
-		gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
-		argpTexto = "CNPJ"
+		gfunPrintTexto("INSCRIÇÃO ESTADUAL DO SUBST.TRIBUT.", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 		vPrtPnt.Y = lPagIni + (7.34 * gCen2Pix)
 		vPrtPnt.X = lXPagIni + 14 * gCen2Pix
-		gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+		gfunPrintTexto("CNPJ", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 		
 		' A correction-letter page replaces the recipient, invoice, tax and carrier blocks with
 		' four boxes. These are the title at 8.58-9.42, event and protocol at 9.52-10.37 split at
@@ -590,10 +555,9 @@ Module modDanfe
 			e.Graphics.DrawLine(lPenImp, lXIniPrint, lYPrinted, lXFinPrint, lYPrinted)
 			
 			vPrtFon = New System.Drawing.Font("Arial",14,FontStyle.Bold)
-			argpTexto = "CC-e - Carta de Correção Eletrônica"
 			vPrtPnt.Y = lPagIni + (8.68 * gCen2Pix)
 			vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-			gfunPrintTexto(argpTexto, vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
+			gfunPrintTexto("CC-e - Carta de Correção Eletrônica", vPrtPnt, 20.2 * gCen2Pix, vPrtFon, Brushes.Black, "C", e, False)
 			
 			lXIniPrint = lXPagIni + 0.25 * gCen2Pix
 			lYPrinted = lPagIni + (8.58 * gCen2Pix)
@@ -631,15 +595,13 @@ Module modDanfe
 			e.Graphics.DrawLine(lPenImp, lXIniPrint, lYPrinted, lXIniPrint, lYFinPrint)
 			
 			vPrtFon = New System.Drawing.Font("Arial",5,FontStyle.Regular)
-			argpTexto = "EVENTO"
 			vPrtPnt.Y = lPagIni + (9.55 * gCen2Pix)
 			vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("EVENTO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			
-			argpTexto = "PROTOCOLO DE AUTORIZAÇÃO DE USO"
 			vPrtPnt.Y = lPagIni + (9.55 * gCen2Pix)
 			vPrtPnt.X = lXPagIni + 7.78 * gCen2Pix
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("PROTOCOLO DE AUTORIZAÇÃO DE USO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			
 			lYPrinted = lPagIni + (10.47 * gCen2Pix)
 			lXIniPrint = lXPagIni + (0.25 * gCen2Pix)
@@ -662,10 +624,9 @@ Module modDanfe
 			e.Graphics.DrawLine(lPenImp, lXIniPrint, lYPrinted, lXIniPrint, lYFinPrint)
 			
 			vPrtFon = New System.Drawing.Font("Arial",5,FontStyle.Regular)
-			argpTexto = "CONDIÇÕES DE USO"
 			vPrtPnt.Y = lPagIni + (10.5 * gCen2Pix)
 			vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("CONDIÇÕES DE USO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			
 			lYPrinted = lPagIni + (13.77 * gCen2Pix)
 			lXIniPrint = lXPagIni + (0.25 * gCen2Pix)
@@ -688,10 +649,9 @@ Module modDanfe
 			e.Graphics.DrawLine(lPenImp, lXIniPrint, lYPrinted, lXIniPrint, lYFinPrint)
 			
 			vPrtFon = New System.Drawing.Font("Arial",5,FontStyle.Regular)
-			argpTexto = "CORREÇÃO"
 			vPrtPnt.Y = lPagIni + (13.8 * gCen2Pix)
 			vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("CORREÇÃO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 		Else
 			' Additional pages skip the recipient, invoice, tax and carrier blocks entirely.
 			If Not vFlaPagAdi Then
@@ -766,71 +726,58 @@ Module modDanfe
 				' Captions sit 0.03 inside the box's top-left corner, e.g. y 8.61 and x 0.28.
 				' Every block below uses the same offsets, so keep them when moving a box.
 				vPrtFon = New System.Drawing.Font("Arial",6,FontStyle.Bold)
-				argpTexto = "DESTINATÁRIO / REMETENTE"
 				vPrtPnt.Y = lPagIni + (8.22 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("DESTINATÁRIO / REMETENTE", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
 				vPrtFon = New System.Drawing.Font("Arial",5,FontStyle.Regular)
-				argpTexto = "NOME/RAZÃO SOCIAL"
 				vPrtPnt.Y = lPagIni + (8.61 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("NOME/RAZÃO SOCIAL", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "C.N.P.J./C.P.F."
 				vPrtPnt.Y = lPagIni + (8.61 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 12.6 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("C.N.P.J./C.P.F.", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "DATA DA EMISSÃO"
 				vPrtPnt.Y = lPagIni + (8.61 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 17.43 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("DATA DA EMISSÃO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "ENDEREÇO"
 				vPrtPnt.Y = lPagIni + (9.46 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("ENDEREÇO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "BAIRRO/DISTRITO"
 				vPrtPnt.Y = lPagIni + (9.46 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 10.44 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("BAIRRO/DISTRITO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "CEP"
 				vPrtPnt.Y = lPagIni + (9.46 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 15.27 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("CEP", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "DATA DE ENTRADA/SAIDA"
 				vPrtPnt.Y = lPagIni + (9.46 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 17.43 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("DATA DE ENTRADA/SAIDA", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "MUNICÍPIO"
 				vPrtPnt.Y = lPagIni + (10.31 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("MUNICÍPIO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "FONE/FAX"
 				vPrtPnt.Y = lPagIni + (10.31 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 7.39 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("FONE/FAX", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "UF"
 				vPrtPnt.Y = lPagIni + (10.31 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 11.45 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("UF", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "INSCRIÇÃO ESTADUAL"
 				vPrtPnt.Y = lPagIni + (10.31 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 12.59 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("INSCRIÇÃO ESTADUAL", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "HORA DA SAIDA"
 				vPrtPnt.Y = lPagIni + (10.31 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 17.43 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("HORA DA SAIDA", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
 				' The invoice box is split at 5.25, 10.25 and 15.25, giving three columns 5 wide
 				' and a last one 4.85 wide.
@@ -870,10 +817,9 @@ Module modDanfe
 				e.Graphics.DrawLine(lPenImp, lXIniPrint, lYPrinted, lXIniPrint, lYFinPrint)
 				
 				vPrtFon = New System.Drawing.Font("Arial",6,FontStyle.Bold)
-				argpTexto = "FATURA/DUPLICATA"
 				vPrtPnt.Y = lPagIni + (11.16 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("FATURA/DUPLICATA", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
 				lYPrinted = lPagIni + (12.78 * gCen2Pix)
 				lXIniPrint = lXPagIni + 0.25 * gCen2Pix
@@ -993,104 +939,85 @@ Module modDanfe
 					e.Graphics.DrawLine(lPenImp, lXIniPrint, lYPrinted, lXIniPrint, lYFinPrint)
 				End If 
 				vPrtFon = New System.Drawing.Font("Arial",6,FontStyle.Bold)
-				argpTexto = "CÁLCULO DO IMPOSTO"
 				vPrtPnt.Y = lPagIni + (12.41 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("CÁLCULO DO IMPOSTO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
 				vPrtFon = New System.Drawing.Font("Arial",5,FontStyle.Regular)
-				argpTexto = "BASE DE CÁLCULO DO I.C.M.S."
 				vPrtPnt.Y = lPagIni + (12.81 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("BASE DE CÁLCULO DO I.C.M.S.", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "VALOR DO I.C.M.S."
 				vPrtPnt.Y = lPagIni + (12.81 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 4.34 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("VALOR DO I.C.M.S.", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "BASE DE CÁLCULO DO ICMS.ST"
 				vPrtPnt.Y = lPagIni + (12.81 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 8.4 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("BASE DE CÁLCULO DO ICMS.ST", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "VALOR DO I.C.M.S. SUBSTITUIÇÃO"
 				vPrtPnt.Y = lPagIni + (12.81 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 12.46 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("VALOR DO I.C.M.S. SUBSTITUIÇÃO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "VALOR TOTAL DOS PRODUTOS"
 				vPrtPnt.Y = lPagIni + (12.81 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 16.52 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("VALOR TOTAL DOS PRODUTOS", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
 				' Each caption's x is its divider from the branch above plus 0.03. The first
 				' caption uses 0.28, which is the left border 0.25 plus 0.03.
 				If vFlaImp = 1 Then
-					argpTexto = "VALOR II"
 					vPrtPnt.Y = lPagIni + (13.69 * gCen2Pix)
 					vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-					gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+					gfunPrintTexto("VALOR II", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 					
-					argpTexto = "VALOR DO FRETE"
 					vPrtPnt.Y = lPagIni + (13.69 * gCen2Pix)
 					vPrtPnt.X = lXPagIni + 3.11 * gCen2Pix
-					gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+					gfunPrintTexto("VALOR DO FRETE", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 					
-					argpTexto = "VALOR DO SEGURO"
 					vPrtPnt.Y = lPagIni + (13.69 * gCen2Pix)
 					vPrtPnt.X = lXPagIni + 5.94 * gCen2Pix
-					gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+					gfunPrintTexto("VALOR DO SEGURO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 					
-					argpTexto = "DESCONTO"
 					vPrtPnt.Y = lPagIni + (13.69 * gCen2Pix)
 					vPrtPnt.X = lXPagIni + 8.77 * gCen2Pix
-					gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+					gfunPrintTexto("DESCONTO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 					
-					argpTexto = "OUTRAS DESP.ACESSORIAS"
 					vPrtPnt.Y = lPagIni + (13.69 * gCen2Pix)
 					vPrtPnt.X = lXPagIni + 11.6 * gCen2Pix
-					gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+					gfunPrintTexto("OUTRAS DESP.ACESSORIAS", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 					
-					argpTexto = "VALOR TOTAL DO IPI"
 					vPrtPnt.Y = lPagIni + (13.69 * gCen2Pix)
 					vPrtPnt.X = lXPagIni + 14.43 * gCen2Pix
-					gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+					gfunPrintTexto("VALOR TOTAL DO IPI", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 					
-					argpTexto = "VALOR TOTAL DA NOTA"
 					vPrtPnt.Y = lPagIni + (13.69 * gCen2Pix)
 					vPrtPnt.X = lXPagIni + 17.26 * gCen2Pix
-					gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+					gfunPrintTexto("VALOR TOTAL DA NOTA", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				Else
-					argpTexto = "VALOR DO FRETE"
 					vPrtPnt.Y = lPagIni + (13.69 * gCen2Pix)
 					vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-					gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+					gfunPrintTexto("VALOR DO FRETE", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 					
-					argpTexto = "VALOR DO SEGURO"
 					vPrtPnt.Y = lPagIni + (13.69 * gCen2Pix)
 					vPrtPnt.X = lXPagIni + 3.58 * gCen2Pix
-					gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+					gfunPrintTexto("VALOR DO SEGURO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 					
-					argpTexto = "DESCONTO"
 					vPrtPnt.Y = lPagIni + (13.69 * gCen2Pix)
 					vPrtPnt.X = lXPagIni + 6.88 * gCen2Pix
-					gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+					gfunPrintTexto("DESCONTO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 					
-					argpTexto = "OUTRAS DESP.ACESSORIAS"
 					vPrtPnt.Y = lPagIni + (13.69 * gCen2Pix)
 					vPrtPnt.X = lXPagIni + 10.18 * gCen2Pix
-					gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+					gfunPrintTexto("OUTRAS DESP.ACESSORIAS", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 					
-					argpTexto = "VALOR TOTAL DO IPI"
 					vPrtPnt.Y = lPagIni + (13.69 * gCen2Pix)
 					vPrtPnt.X = lXPagIni + 13.48 * gCen2Pix
-					gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+					gfunPrintTexto("VALOR TOTAL DO IPI", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 					
-					argpTexto = "VALOR TOTAL DA NOTA"
 					vPrtPnt.Y = lPagIni + (13.69 * gCen2Pix)
 					vPrtPnt.X = lXPagIni + 16.78 * gCen2Pix
-					gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+					gfunPrintTexto("VALOR TOTAL DA NOTA", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				End If 
 				
 				lYPrinted = lPagIni + (14.9 * gCen2Pix)
@@ -1180,101 +1107,82 @@ Module modDanfe
 				e.Graphics.DrawRectangle(lPenImp, lXIniPrint, lYPrinted, lXFinPrint, lYFinPrint)
 				
 				vPrtFon = New System.Drawing.Font("Arial",6,FontStyle.Bold)
-				argpTexto = "TRANSPORTADOR/VOLUMES TRANSPORTADOS"
 				vPrtPnt.Y = lPagIni + (14.56 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("TRANSPORTADOR/VOLUMES TRANSPORTADOS", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
 				vPrtFon = New System.Drawing.Font("Arial",5,FontStyle.Regular)
-				argpTexto = "NOME/RAZÃO SOCIAL"
 				vPrtPnt.Y = lPagIni + (14.93 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("NOME/RAZÃO SOCIAL", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "FRETE POR CONTA"
 				vPrtPnt.Y = lPagIni + (14.93 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 9.3 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("FRETE POR CONTA", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "0 - EMITENTE"
 				vPrtPnt.Y = lPagIni + (15.18 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 9.3 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("0 - EMITENTE", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "1 - DESTINATÁRIO"
 				vPrtPnt.Y = lPagIni + (15.43 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 9.3 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("1 - DESTINATÁRIO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "CODIGO ANTT"
 				vPrtPnt.Y = lPagIni + (14.93 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 12.09 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("CODIGO ANTT", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "PLACA DO VEICULO"
 				vPrtPnt.Y = lPagIni + (14.93 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 13.87 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("PLACA DO VEICULO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "UF"
 				vPrtPnt.Y = lPagIni + (14.93 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 16.16 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("UF", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "CNPJ/CPF"
 				vPrtPnt.Y = lPagIni + (14.93 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 16.92 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("CNPJ/CPF", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "ENDEREÇO"
 				vPrtPnt.Y = lPagIni + (15.78 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("ENDEREÇO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "MUNICIPIO"
 				vPrtPnt.Y = lPagIni + (15.78 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 9.3 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("MUNICIPIO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "UF"
 				vPrtPnt.Y = lPagIni + (15.78 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 16.16 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("UF", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "INSCRIÇÃO ESTADUAL"
 				vPrtPnt.Y = lPagIni + (15.78 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 16.92 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("INSCRIÇÃO ESTADUAL", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "QUANTIDADE"
 				vPrtPnt.Y = lPagIni + (16.63 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("QUANTIDADE", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "ESPECIE"
 				vPrtPnt.Y = lPagIni + (16.63 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 3.2 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("ESPECIE", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "MARCA"
 				vPrtPnt.Y = lPagIni + (16.63 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 6.25 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("MARCA", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "NÚMERO"
 				vPrtPnt.Y = lPagIni + (16.63 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 9.3 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("NÚMERO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "PESO BRUTO"
 				vPrtPnt.Y = lPagIni + (16.63 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 14.13 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("PESO BRUTO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
-				argpTexto = "PESO LÍQUIDO"
 				vPrtPnt.Y = lPagIni + (16.63 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 17.56 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("PESO LÍQUIDO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			End If
 			
 			' yBottomQuadProd is the top of the product table, not its bottom. On the first page
@@ -1374,88 +1282,72 @@ Module modDanfe
 			e.Graphics.DrawLine(lPenImp, lXIniPrint, lYPrinted, lXIniPrint, lYFinPrint)
 			
 			vPrtFon = New System.Drawing.Font("Arial",6,FontStyle.Bold)
-			argpTexto = "DADOS DOS PRODUTOS"
 			' The title sits 0.32 above the table top. Column captions sit 0.1 into the header
 			' band, at each mnPrtIni offset plus 0.03.
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd - 0.32) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + (0.28 * gCen2Pix)
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("DADOS DOS PRODUTOS", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			vPrtFon = New System.Drawing.Font("Arial",5,FontStyle.Regular)
-			argpTexto = "COD.PROD."
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd + 0.1) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
-			argpTexto = "DESCRIÇÃO DOS PRODUTOS/SERVIÇOS"
+			gfunPrintTexto("COD.PROD.", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd + 0.1) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + mnPrtIniVDe + (0.03 * gCen2Pix)
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("DESCRIÇÃO DOS PRODUTOS/SERVIÇOS", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			
 			vPrtFon = New System.Drawing.Font("Arial",5,FontStyle.Bold)
-			argpTexto = "NCM/SH"
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd + 0.1) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + mnPrtIniCFi + (0.03 * gCen2Pix)
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("NCM/SH", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			
 			vPrtFon = New System.Drawing.Font("Arial",5,FontStyle.Regular)
-			argpTexto = "CST"
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd + 0.1) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + mnPrtIniCst + (0.03 * gCen2Pix)
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("CST", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			vPrtFon = New System.Drawing.Font("Arial",5,FontStyle.Regular)
-			argpTexto = "CFOP"
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd + 0.1) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + mnPrtIniCfo + (0.03 * gCen2Pix)
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
-			argpTexto = "UNID"
+			gfunPrintTexto("CFOP", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd + 0.1) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + mnPrtIniUND + (0.03 * gCen2Pix)
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("UNID", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			
-			argpTexto = "QUANT"
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd + 0.1) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + mnPrtIniQtd + (0.03 * gCen2Pix)
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("QUANT", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			
-			argpTexto = "VALOR UNIT"
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd + 0.1) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + mnPrtIniVUn + (0.03 * gCen2Pix)
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("VALOR UNIT", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			
-			argpTexto = "VALOR TOTAL"
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd + 0.1) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + mnPrtIniVTo + (0.03 * gCen2Pix)
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("VALOR TOTAL", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			
-			argpTexto = "B.CALC.ICMS"
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd + 0.1) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + mnPrtIniBIc + (0.03 * gCen2Pix)
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("B.CALC.ICMS", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			
-			argpTexto = "VALOR ICMS"
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd + 0.1) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + mnPrtIniIcm + (0.03 * gCen2Pix)
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("VALOR ICMS", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			
-			argpTexto = "VALOR IPI"
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd + 0.1) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + mnPrtIniVIP + (0.03 * gCen2Pix)
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("VALOR IPI", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			
 			vPrtFon = New System.Drawing.Font("Arial", 5, FontStyle.Bold)
-			argpTexto = "ALIQUOTAS"
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd + 0.02) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + mnPrtIniAIc + (0.03 * gCen2Pix)
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("ALIQUOTAS", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			
-			argpTexto = "ICMS"
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd + 0.25) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + mnPrtIniAIc + (0.03 * gCen2Pix)
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("ICMS", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			
-			argpTexto = "IPI"
 			vPrtPnt.Y = lPagIni + ((yBottomQuadProd + 0.25) * gCen2Pix)
 			vPrtPnt.X = lXPagIni + mnPrtIniAIp + (0.03 * gCen2Pix)
-			gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+			gfunPrintTexto("IPI", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 			
 			vPrtFon = New System.Drawing.Font("Arial", 5, FontStyle.Regular)
 			
@@ -1508,23 +1400,20 @@ Module modDanfe
 				End If
 				
 				vPrtFon = New System.Drawing.Font("Arial", 6, FontStyle.Bold)
-				argpTexto = "DADOS ADICIONAIS"
 				vPrtPnt.Y = lPagIni + (25.99 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("DADOS ADICIONAIS", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
 				vPrtFon = New System.Drawing.Font("Arial", 5, FontStyle.Regular)
-				argpTexto = "INFORMAÇÕES COMPLEMENTARES"
 				vPrtPnt.Y = lPagIni + (26.36 * gCen2Pix)
 				vPrtPnt.X = lXPagIni + 0.28 * gCen2Pix
-				gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+				gfunPrintTexto("INFORMAÇÕES COMPLEMENTARES", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				
 				If Not mnContig Then
 					vPrtFon = New System.Drawing.Font("Arial", 5, FontStyle.Regular)
-					argpTexto = "RESERVADO AO FISCO"
 					vPrtPnt.Y = lPagIni + (26.36 * gCen2Pix)
 					vPrtPnt.X = lXPagIni + 13.2 * gCen2Pix
-					gfunPrintTexto(argpTexto, vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
+					gfunPrintTexto("RESERVADO AO FISCO", vPrtPnt, 600, vPrtFon, Brushes.Black, "L", e, False)
 				End If
 			End If 
 		End If 

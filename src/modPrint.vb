@@ -55,7 +55,7 @@ Module modPrint
     Public Sub gfunPrintTexto(ByVal vTexto As String, ByRef vPos As PointF, ByVal vWidth As Integer, ByVal vFont As Font, ByVal vBrush As Brush, ByVal vAlign As String, ByVal e As System.Drawing.Printing.PrintPageEventArgs, Optional ByVal vTruncate As Boolean = False)
         Dim vvTexto As String
         Dim vTamanho As SizeF
-        Dim vPosX, vPosY As Single
+        Dim vPosX As Single
         Dim vImp As String
 
         vvTexto = vTexto
@@ -106,7 +106,7 @@ Module modPrint
     Public Sub gfunPrintTextoDum(ByVal vTexto As String, ByRef vPos As PointF, ByVal vWidth As Integer, ByVal vFont As Font, ByVal vBrush As Brush, ByVal vAlign As String, ByVal e As System.Drawing.Printing.PrintPageEventArgs, Optional ByVal vTruncate As Boolean = False)
         Dim vvTexto As String
         Dim vTamanho As SizeF
-        Dim vPosX, vPosY As Single
+        Dim vPosX As Single
         Dim vImp As String
 
         vvTexto = vTexto
@@ -254,8 +254,8 @@ Module modPrint
     Sub mSubPrintLogo(ByVal e As System.Drawing.Printing.PrintPageEventArgs, ByVal vTop As Integer, ByVal vLeft As Integer, Optional ByVal vMaxHeight As Integer = 0, Optional ByVal vMaxWidth As Integer = 0, Optional ByVal vSeqEmp As Integer = 1)
         Dim vPicLogo As PictureBox
         Dim vArquivo, vPath As String
-        Dim vCown, vCowBmp As Integer
-        Dim vRetPath As Rectangle
+        Dim vAltura, vLargura As Integer
+        Dim vRetangulo As Rectangle
 
         vPicLogo = New PictureBox()
         vPath = My.Application.Info.DirectoryPath
@@ -270,19 +270,19 @@ Module modPrint
             mSubConvBitmap(vPicLogo) 'converte imagem jpg em bitmap
             vPicLogo.SizeMode = PictureBoxSizeMode.AutoSize 'define o tamanho da imagem ao tamanho real
             ' The sizes are read after the bitmap conversion and AutoSize. If vMaxHeight and
-            ' vMaxWidth are both 0, vRetPath keeps a width and height of zero.
-            vCown = vPicLogo.Height 'recupera altura real da imagem
-            vCowBmp = vPicLogo.Width 'recupera a largura real da imagem
+            ' vMaxWidth are both 0, vRetangulo keeps a width and height of zero.
+            vAltura = vPicLogo.Height 'recupera altura real da imagem
+            vLargura = vPicLogo.Width 'recupera a largura real da imagem
             'Se exisir altura máxima definida por parametro
             If vMaxHeight <> 0 Then
                 'Se altura maxima definida for menor que a altura real
-                If vCown > vMaxHeight Then
-                    vRetPath.Height = vMaxHeight 'define altura maxima recebida por parametro
+                If vAltura > vMaxHeight Then
+                    vRetangulo.Height = vMaxHeight 'define altura maxima recebida por parametro
                     'define a largura proporcional a altura máxima definida pela parametro
-                    vRetPath.Width = (vCowBmp * vMaxHeight) / vCown
+                    vRetangulo.Width = (vLargura * vMaxHeight) / vAltura
                 Else
-                    vRetPath.Height = vPicLogo.Height ' define a altura da impressão com a altura real
-                    vRetPath.Width = vPicLogo.Width 'define a largura da impressão com a largura real
+                    vRetangulo.Height = vPicLogo.Height ' define a altura da impressão com a altura real
+                    vRetangulo.Width = vPicLogo.Width 'define a largura da impressão com a largura real
                 End If
             End If
             'Se exisir largura máxima definida por parametro
@@ -290,19 +290,19 @@ Module modPrint
                 ' The width limit applies only when the image is wider than 2.8*39 = 109.2,
                 ' whatever vMaxWidth is. When both limits are set, this block runs last and its
                 ' size wins.
-                If vCowBmp > (2.8 * gCen2Pix) Then
-                    vRetPath.Width = vMaxWidth 'define largura maxima recebida por parametro
+                If vLargura > (2.8 * gCen2Pix) Then
+                    vRetangulo.Width = vMaxWidth 'define largura maxima recebida por parametro
                     'define altura proporcional à larguma maxima definida por parâmetro
-                    vRetPath.Height = (vCown * vMaxWidth) / vCowBmp
+                    vRetangulo.Height = (vAltura * vMaxWidth) / vLargura
                 Else
-                    vRetPath.Width = vPicLogo.Width 'define largura da impressão com a largura real
-                    vRetPath.Height = vPicLogo.Height 'define altura da impressão com a altura real
+                    vRetangulo.Width = vPicLogo.Width 'define largura da impressão com a largura real
+                    vRetangulo.Height = vPicLogo.Height 'define altura da impressão com a altura real
                 End If
             End If
-            vRetPath.X = vLeft 'define posição horizontal
-            vRetPath.Y = vTop 'define posição vertical
+            vRetangulo.X = vLeft 'define posição horizontal
+            vRetangulo.Y = vTop 'define posição vertical
             'imprime imagem convertida para bitmap no contexto de impressao respeitando tamanhoe e posição 
-            e.Graphics.DrawImage(vPicLogo.Image, vRetPath)
+            e.Graphics.DrawImage(vPicLogo.Image, vRetangulo)
             vPicLogo.Image.Dispose()
         End If
         vPicLogo.Dispose()
@@ -462,7 +462,7 @@ Module modPrint
         Next
 
         'calcula o digito verificador
-        vVlrAux = CInt(vDvAux) Mod 103
+        vVlrAux = vDvAux Mod 103
 
         'concatena o codigo com o de inicio 105 (C)
         For vPos = 1 To Len(vCodigo) Step 2

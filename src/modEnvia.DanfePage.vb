@@ -33,22 +33,20 @@ Partial Public Class modEnvia
         Dim msDes_Estado As String
         Dim mnFlaTotDev As Integer
         Dim mnFlaImpFat As Integer
-        Dim mnFlaIation As Integer
+        Dim mnFlaImpFam As Integer
         Dim mbNaoAutorizada As Boolean
         Dim msFonte As String
         Dim mnY As Single
         Dim msDocIES As String
         Dim mnLef As Single
         Dim mnTop As Integer
-        Dim msCodPrd As String
         Dim msObs As String
-        Dim mnParIMpNumProd As Integer
+        Dim mnParImpNumProd As Integer
         Dim mnQtdCas3 As Integer
         Dim mpPct As New PointF
         Dim mnAuxCCe As Integer
         Dim mnQtdFat As Integer
         Dim sSql As String = ""
-        msCodPrd = "55"
         Dim msEmp_EstEnt As String
         Dim msTex As String
         ' msSerie is fixed at "1", and this is what the contingency key uses. msSerieNf is not
@@ -94,7 +92,7 @@ Partial Public Class modEnvia
         msSerieNf = ""
         msEndNomEnt = ""
         msObs = ""
-        mnFlaIation = 0
+        mnFlaImpFam = 0
         mbNaoAutorizada = False
         mnFlaTotDev = 0
         mnFlaImpFat = 0
@@ -122,7 +120,7 @@ Partial Public Class modEnvia
 
         ' A value of 0 prints CodMat in the code column; any other value prints CodInt. Both
         ' passes read the same setting.
-        mnParIMpNumProd = CInt(gFunPegaParametro("gParCodMatInt", "1"))
+        mnParImpNumProd = CInt(gFunPegaParametro("gParCodMatInt", "1"))
         ' Number of decimals for quantities in both the measuring and the printing format. For
         ' example, 2 gives "0.00" and 3.5 prints 3.50; 0 prints whole numbers.
         mnQtdCas3 = CInt(Val(gFunPegaRegistro("DecQtde", "2", 1)))
@@ -163,7 +161,7 @@ Partial Public Class modEnvia
                 ' A nonzero value switches all three item queries to the VDAF rows. Those rows
                 ' take code, description and unit from the item itself, without any catalogue
                 ' join.
-                mnFlaIation = CInt(gFunMostra(RdoCab, "FlaImpFam", 0))
+                mnFlaImpFam = CInt(gFunMostra(RdoCab, "FlaImpFam", 0))
 
                 ' A note flagged FlaNFComp = 1 never prints grouped lines, whatever FlaComp
                 ' says on the operation.
@@ -212,7 +210,7 @@ Partial Public Class modEnvia
             mnPrtLarAIc = 0.6 * gCen2Pix()
             mnPrtLarAIp = 0.6 * gCen2Pix()
 
-            If mnFlaIation Then
+            If mnFlaImpFam Then
 
                 sSql = ""
                 sSql = sSql & "SELECT  "
@@ -359,7 +357,7 @@ Partial Public Class modEnvia
 
                 Do While RdoCab.Read
 
-                    If mnParIMpNumProd = 0 Then
+                    If mnParImpNumProd = 0 Then
                         msTex = Trim(gFunMostra(RdoCab, "CodMat", ""))
                     Else
                         msTex = Trim(gFunMostra(RdoCab, "CodInt", ""))
@@ -520,7 +518,7 @@ Partial Public Class modEnvia
             ' further down. Otherwise the page count printed as "001/00n" no longer matches
             ' the pages actually produced. It reads only the columns needed to measure row
             ' height.
-            If mnFlaIation Then
+            If mnFlaImpFam Then
 
                 sSql = ""
                 sSql = sSql & "SELECT  "
@@ -616,7 +614,7 @@ Partial Public Class modEnvia
                     ' copied here.
                     Do While RdoCab.Read
 
-                        If mnParIMpNumProd = 0 Then
+                        If mnParImpNumProd = 0 Then
                             msTex = gFunMostra(RdoCab, "CodMat", "")
                         Else
                             msTex = gFunMostra(RdoCab, "CodInt", "")
@@ -647,7 +645,7 @@ Partial Public Class modEnvia
                             mnPrtIniVIP1 = mnTop + mnTopQuadProd2 * gCen2Pix()
                         End If
 
-                        If mnParIMpNumProd = 0 Then
+                        If mnParImpNumProd = 0 Then
                             msTex = gFunMostra(RdoCab, "CodMat", "")
                         Else
                             msTex = gFunMostra(RdoCab, "CodInt", "")
@@ -763,7 +761,7 @@ Partial Public Class modEnvia
 
                         Do While RdoCab.Read
 
-                            If mnParIMpNumProd = 0 Then
+                            If mnParImpNumProd = 0 Then
                                 msTex = gFunMostra(RdoCab, "CodMat", "")
                             Else
                                 msTex = gFunMostra(RdoCab, "CodInt", "")
@@ -783,7 +781,7 @@ Partial Public Class modEnvia
                                 mnPrtIniVIP1 = mnTop + mnTopQuadProd2 * gCen2Pix()
                             End If
 
-                            If mnParIMpNumProd = 0 Then
+                            If mnParImpNumProd = 0 Then
                                 msTex = gFunMostra(RdoCab, "CodMat", "")
                             Else
                                 msTex = gFunMostra(RdoCab, "CodInt", "")
@@ -861,12 +859,12 @@ Partial Public Class modEnvia
         ' The page frame is drawn before any text. Only the first item page passes False as
         ' the second argument, and only correction-letter pages pass True as the last.
         If mnFlaImpCCe Then
-            gSubmImprimeMascaraDanfe(e, True, mnFlaImpFat, True)
+            gSubImprimeMascaraDanfe(e, True, mnFlaImpFat, True)
         Else
             If mnIndPag = 1 Then
-                gSubmImprimeMascaraDanfe(e, False, mnFlaImpFat, False)
+                gSubImprimeMascaraDanfe(e, False, mnFlaImpFat, False)
             Else
-                gSubmImprimeMascaraDanfe(e, True, mnFlaImpFat, False)
+                gSubImprimeMascaraDanfe(e, True, mnFlaImpFat, False)
             End If
         End If
 
@@ -1834,7 +1832,7 @@ Partial Public Class modEnvia
             ' The correction-letter branch replaces the whole item area on those pages.
             If Not mnFlaImpCCe Then
 
-                If mnFlaIation Then
+                If mnFlaImpFam Then
 
                     sSql = ""
                     sSql = sSql & "SELECT  "
@@ -2068,7 +2066,7 @@ Partial Public Class modEnvia
                             ' of that page. A row is never split across pages.
                             mnSeqOrdImp = Trim(gFunMostra(RdoCab, "SeqOrdDoc", 0))
 
-                            If mnParIMpNumProd = 0 Then
+                            If mnParImpNumProd = 0 Then
                                 msTex = gFunMostra(RdoCab, "CodMat", "")
                             Else
                                 msTex = gFunMostra(RdoCab, "CodInt", "")
@@ -2102,7 +2100,7 @@ Partial Public Class modEnvia
 
                                 ' Rows with code 9999 and a zero total print only their
                                 ' description. Every other row also gets its code and values.
-                                If mnParIMpNumProd = 0 Then
+                                If mnParImpNumProd = 0 Then
                                     msTex = gFunMostra(RdoCab, "CodMat", "")
                                 Else
                                     msTex = gFunMostra(RdoCab, "CodInt", "")
@@ -2405,7 +2403,7 @@ Partial Public Class modEnvia
                                 ' again at this same row.
                                 msDescComp = Trim(gFunMostra(RdoCab, "Descricao", "")) + Trim(gFunMostra(RdoCab, "CodMat", ""))
 
-                                If mnParIMpNumProd = 0 Then
+                                If mnParImpNumProd = 0 Then
                                     msTex = gFunMostra(RdoCab, "CodMat", "")
                                 Else
                                     msTex = gFunMostra(RdoCab, "CodInt", "")
@@ -2428,7 +2426,7 @@ Partial Public Class modEnvia
                                     Exit Sub
                                 End If
 
-                                If mnParIMpNumProd = 0 Then
+                                If mnParImpNumProd = 0 Then
                                     msTex = gFunMostra(RdoCab, "CodMat", "")
                                 Else
                                     msTex = gFunMostra(RdoCab, "CodInt", "")
