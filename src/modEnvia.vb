@@ -78,34 +78,34 @@ Partial Public Class modEnvia
         Dim vResposta As String
         Dim vPathSchema As String
 
-        Dim gPath As String = My.Application.Info.DirectoryPath
+        Dim sPathApp As String = My.Application.Info.DirectoryPath
         Dim cert As X509Certificate2
         Dim ArqTemp As String
-        Dim gPathMsgTemp As String
+        Dim sPathMsgTemp As String
 
-        gPathMsgTemp = gFunPegaRegistro("Path", My.Computer.FileSystem.SpecialDirectories.ProgramFiles & "\ValvoRio", gnSeqEmp)
+        sPathMsgTemp = gFunPegaRegistro("Path", My.Computer.FileSystem.SpecialDirectories.ProgramFiles & "\ValvoRio", gnSeqEmp)
 
         ArqTemp = "cons-cad.xml"
 
-        Dim sNomeMaquina As String = ""
+        Dim sUF As String = ""
 
         ' These settings are always read for company 1, whatever vSeqEmp is. Only the path and the
         ' certificate use gnSeqEmp.
-        sNomeMaquina = gFunPegaRegistro("UF", "SP", 1)
+        sUF = gFunPegaRegistro("UF", "SP", 1)
 
         gURL_CadConsultaCadastro = gFunPegaRegistro("NfeConsultaCadastro", "https://homologacao.nfe.fazenda.sp.gov.br/nfeweb/services/CadConsultaCadastro2.asmx", 1)
         mnTipAmb = gFunPegaRegistro("TipAmb", "2", 1)
         mnVersao = gFunPegaRegistro("Versao", "2.00", 1)
 
-        If Not Directory.Exists(gPathMsgTemp) Then
-            My.Computer.FileSystem.CreateDirectory(gPathMsgTemp)
+        If Not Directory.Exists(sPathMsgTemp) Then
+            My.Computer.FileSystem.CreateDirectory(sPathMsgTemp)
         End If
 
-        If Not Directory.Exists(gPathMsgTemp & "\Temporario") Then
-            My.Computer.FileSystem.CreateDirectory(gPathMsgTemp & "\Temporario")
+        If Not Directory.Exists(sPathMsgTemp & "\Temporario") Then
+            My.Computer.FileSystem.CreateDirectory(sPathMsgTemp & "\Temporario")
         End If
 
-        Dim vXML As XmlTextWriter = New XmlTextWriter(gPathMsgTemp & "\" & "Temporario\" & ArqTemp, Encoding.UTF8)
+        Dim vXML As XmlTextWriter = New XmlTextWriter(sPathMsgTemp & "\" & "Temporario\" & ArqTemp, Encoding.UTF8)
 
         vXML.WriteStartDocument()
 
@@ -158,7 +158,7 @@ Partial Public Class modEnvia
             vPathSchema = "schemas\consCad_v1.01.xsd"
         End If
         ' Validação do XML com o Schema (arquivo de validação)
-        If Not mFunValidaXML(gPathMsgTemp & "\Temporario\" & ArqTemp, gPath & "\" & vPathSchema) Then
+        If Not mFunValidaXML(sPathMsgTemp & "\Temporario\" & ArqTemp, sPathApp & "\" & vPathSchema) Then
             gFunDadosCadastrais = False
             vRet = gFunMsgErro("Erro na validação do XML (" & vPathSchema & "): " & msErroStrCen, mnTipAmb, vVerPro)
             Exit Function
@@ -166,7 +166,6 @@ Partial Public Class modEnvia
 
         cert = New X509Certificate2()
 
-        Dim AD As New AssinaturaDigital
         Dim oCertificado As New Certificado()
         Dim Vcert As String = ""
         Dim VcertSenha As String = ""
@@ -197,7 +196,7 @@ Partial Public Class modEnvia
         Else
             sHead = mFunCriaCabecalho("1.02", "1.01")
 
-            streamReader = File.OpenText(gPathMsgTemp & "\" & "Temporario\" & ArqTemp)
+            streamReader = File.OpenText(sPathMsgTemp & "\" & "Temporario\" & ArqTemp)
             sDados = streamReader.ReadToEnd()
             streamReader.Close()
 
@@ -216,7 +215,7 @@ Partial Public Class modEnvia
             If mnVersao = "2.00" Then
 
                 _Response = New Object()
-                xdoc.Load(gPathMsgTemp & "\" & "Temporario\" & ArqTemp)
+                xdoc.Load(sPathMsgTemp & "\" & "Temporario\" & ArqTemp)
                 _Response = oDadosNfe.consultaCadastro2(xdoc.DocumentElement)
                 vResposta = _Response.OuterXml
             Else
@@ -228,20 +227,20 @@ Partial Public Class modEnvia
 
             End If
 
-            Dim gStatus As String = _Response.GetElementsByTagName("cStat").Item(0).InnerText
-            Dim gMotivo As String = _Response.GetElementsByTagName("xMotivo").Item(0).InnerText
+            Dim sStatus As String = _Response.GetElementsByTagName("cStat").Item(0).InnerText
+            Dim sMotivo As String = _Response.GetElementsByTagName("xMotivo").Item(0).InnerText
             ' Only cStat "111" counts as success, and then vRet gets the raw response XML. Any
             ' other status returns False with "status-motivo" passed through gFunMsgErro. If the
             ' response has no cStat or xMotivo element, Item(0) is Nothing and the Catch below
             ' turns it into an error message.
-            If gStatus = "111" Then
+            If sStatus = "111" Then
                 vRet = vResposta
                 gFunDadosCadastrais = True
                 Exit Function
             End If
 
             gFunDadosCadastrais = False
-            vRet = gStatus + "-" + gMotivo
+            vRet = sStatus + "-" + sMotivo
             vRet = gFunMsgErro(vRet, mnTipAmb, vVerPro)
             Exit Function
 
@@ -255,5 +254,3 @@ Partial Public Class modEnvia
 #End Region
 
 End Class
-
-' End of Namespace ValvoRio

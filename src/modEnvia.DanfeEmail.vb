@@ -152,25 +152,25 @@ Partial Public Class modEnvia
 
             lrPrintDocument.PrinterSettings.PrinterName = "Neevia docCreator"
 
-            Dim TMP As String
+            Dim lsArqPS As String
             Dim lnErr As Integer
             ' PostScript is spooled to a temporary file named TempDir + GUID + ".ps" and then
             ' converted. In VB, comparing a string to Nothing is also true for "", so an empty
             ' result takes the message branch.
-            TMP = dc.getParameter("TempDir") + dc.GUID + ".ps"
-            If TMP = Nothing Then
+            lsArqPS = dc.getParameter("TempDir") + dc.GUID + ".ps"
+            If lsArqPS = Nothing Then
                 MsgBox("Precisa ser instalado o programa " + Chr(34) + "NEEVIA DocCreator v4.0" + Chr(34) + " para a geração do arquivo PDF ")
             Else
-                lrPrintDocument.PrinterSettings.PrintFileName = TMP
+                lrPrintDocument.PrinterSettings.PrintFileName = lsArqPS
                 lrPrintDocument.PrinterSettings.PrintToFile = True
                 lrPrintDocument.Print()
 
-                dc.setInputDocument(TMP)
+                dc.setInputDocument(lsArqPS)
 
                 ' A nonzero result from create is treated as failure. The temporary .ps file is
                 ' deleted whether or not create succeeded.
                 lnErr = dc.create
-                dc.fileDelete(TMP)
+                dc.fileDelete(lsArqPS)
 
                 dc = Nothing
 

@@ -11,9 +11,6 @@ Imports ValvoRio.AssinaXML
 
 Partial Public Class modEnvia
 
-#Region "VB6 Fields"
-#End Region
-
 
     ''' <summary>
     ''' Cancels the invoice whose StMovNotaVda.SeqReg is vSeqReg. It returns True only when the
@@ -49,8 +46,8 @@ Partial Public Class modEnvia
     Dim dsRetorno As String
     Dim vsRetProc As String
     Dim vsPathRetProc As String
-    Dim vsRetorno1 As String 'recebe o retorno do método da webservice
-    Dim vsRetorno2 As String
+    Dim vsMotivo As String 'recebe o retorno do método da webservice
+    Dim vsRetornoXML As String
     Dim r As System.IO.StreamReader
 
     ' A blank or whitespace-only reason stops the call before any registry, database or network
@@ -297,12 +294,12 @@ Partial Public Class modEnvia
     'carrega objeto webservice sef, passa cabec p/ o ws e envia o XML
     Dim cabec As nfeCabecMsg
     Dim nfeCanc As Object
-    Dim obj1 As Object
+    Dim objServico As Object
 
     'Versão 2.00
     If mnVersao = "2.00" Then
-        obj1 = New NfeCancelamento2()
-        obj1.ClientCertificates.Add(dsCert)
+        objServico = New NfeCancelamento2()
+        objServico.ClientCertificates.Add(dsCert)
         'O cabecalho 2.00 eh um objeto do tipo nfeCabecMsg com
         '2 elementos: cUF e versaoDados, atribuido ao objeto de serviço.
         cabec = New nfeCabecMsg
@@ -310,7 +307,7 @@ Partial Public Class modEnvia
         ' row.
         cabec.cUF = vsCodIBGE
         cabec.versaoDados = "2.00"
-        obj1.nfeCabecMsgValue = cabec
+        objServico.nfeCabecMsgValue = cabec
     Else
         'Cabecalho do SOAPheader para a versao 1.02
         Cabecalho = mFunCriaCabecalho("1.02", "1.07")
@@ -321,10 +318,10 @@ Partial Public Class modEnvia
         r.Close()
 
         ' Version 1.07 sends the header string and the request text rather than an XmlNode.
-        obj1 = New NfeCancelamento()
+        objServico = New NfeCancelamento()
 
         'Adiciona certificado para comunicação com o SEFAZ
-        obj1.ClientCertificates.Add(dsCert)
+        objServico.ClientCertificates.Add(dsCert)
     End If
 
     vsRetProc = String.Empty
@@ -342,7 +339,7 @@ Partial Public Class modEnvia
             Doc.Load(dsPath & "\" & "Temporario" & "\" & dsArquivoXml)
 
             'Chama o método do objeto que executa o serviço de Cancelamento
-            nfeCanc = obj1.nfeCancelamentoNF2(Doc.DocumentElement)
+            nfeCanc = objServico.nfeCancelamentoNF2(Doc.DocumentElement)
         Else
 
             nfeCanc = New XmlDocument
@@ -351,7 +348,7 @@ Partial Public Class modEnvia
             nfeCanc.XmlResolver = Nothing
 
             'Chama o método do objeto que executa o serviço de Cancelamento
-            vsRetProc = obj1.nfeCancelamentoNF(Cabecalho, MsgXml)   '1.00
+            vsRetProc = objServico.nfeCancelamentoNF(Cabecalho, MsgXml)   '1.00
 
             'Carrega o XML de retorno em uma variavel XMLDocument
             nfeCanc.LoadXml(vsRetProc)  '1.02+
@@ -362,19 +359,19 @@ Partial Public Class modEnvia
         ' A response without cStat or xMotivo makes Item(0) Nothing. InnerText then throws and the
         ' Catch returns False.
         dsRetorno = nfeCanc.GetElementsByTagName("cStat").Item(0).InnerText
-        vsRetorno1 = nfeCanc.GetElementsByTagName("xMotivo").Item(0).InnerText
+        vsMotivo = nfeCanc.GetElementsByTagName("xMotivo").Item(0).InnerText
 
         ' Both 101 and 218 count as cancelled. Any other status returns False with
         ' "cStat-xMotivo".
         If dsRetorno = "101" Or dsRetorno = "218" Then
             gFunCancelaNFE = True
 
-            vsRetorno2 = nfeCanc.InnerXml
+            vsRetornoXML = nfeCanc.InnerXml
             ' The archive is named after the key, followed by "-procCancNFe.xml".
             vsPathRetProc = Trim(vs_ChaveAcesso) & "-procCancNFe.xml"
 
             'Pega apenas os elementos necessarios do XMl de retorno
-            vsRetorno2 = gFunPegaXML(vsRetorno2, "infCanc")
+            vsRetornoXML = gFunPegaXML(vsRetornoXML, "infCanc")
             vs_vnProtCanc = nfeCanc.GetElementsByTagName("nProt").Item(0).InnerText
             vs_dhRecbtoCanc = nfeCanc.GetElementsByTagName("dhRecbto").Item(0).InnerText
 
@@ -385,7 +382,7 @@ Partial Public Class modEnvia
             vsSql = vsSql & "SET "
             vsSql = vsSql & "   FlaCanc = 1, "
             vsSql = vsSql & "   MotCanc = '" & gFunTrataAspa(vMotCanc) & "', "
-            vsSql = vsSql & "   MotivoNFe = '" & gFunTrataAspa(dsRetorno & "-" & vsRetorno1) & "', "
+            vsSql = vsSql & "   MotivoNFe = '" & gFunTrataAspa(dsRetorno & "-" & vsMotivo) & "', "
             vsSql = vsSql & "   vnProtCanc = '" & gFunTrataAspa(vs_vnProtCanc) & "', "
             ' dhRecbto is reparsed with DateValue/TimeValue and stored as "yyyyMMdd HH:mm:ss".
             vsSql = vsSql & "   dhRecbtoCanc  = '" & Format(DateValue(vs_dhRecbtoCanc), "yyyyMMdd") & " " & Format(TimeValue(vs_dhRecbtoCanc), "HH:mm:ss") & "' "
@@ -425,14 +422,14 @@ Partial Public Class modEnvia
             gravar.Write("<infCanc>")
             ' The retCancNFe content is rebuilt from these elements in this fixed sequence, and
             ' the file is then checked against the procCancNFe schema.
-            gravar.Write(gFunPegaXML(vsRetorno2, "tpAmb"))
-            gravar.Write(gFunPegaXML(vsRetorno2, "verAplic"))
-            gravar.Write(gFunPegaXML(vsRetorno2, "cStat"))
-            gravar.Write(gFunPegaXML(vsRetorno2, "xMotivo"))
-            gravar.Write(gFunPegaXML(vsRetorno2, "cUF"))
-            gravar.Write(gFunPegaXML(vsRetorno2, "chNFe"))
-            gravar.Write(gFunPegaXML(vsRetorno2, "dhRecbto"))
-            gravar.Write(gFunPegaXML(vsRetorno2, "nProt"))
+            gravar.Write(gFunPegaXML(vsRetornoXML, "tpAmb"))
+            gravar.Write(gFunPegaXML(vsRetornoXML, "verAplic"))
+            gravar.Write(gFunPegaXML(vsRetornoXML, "cStat"))
+            gravar.Write(gFunPegaXML(vsRetornoXML, "xMotivo"))
+            gravar.Write(gFunPegaXML(vsRetornoXML, "cUF"))
+            gravar.Write(gFunPegaXML(vsRetornoXML, "chNFe"))
+            gravar.Write(gFunPegaXML(vsRetornoXML, "dhRecbto"))
+            gravar.Write(gFunPegaXML(vsRetornoXML, "nProt"))
             gravar.Write("</infCanc>")
             gravar.Write("</retCancNFe>")
             gravar.Write("</procCancNFe>")
@@ -460,7 +457,7 @@ Partial Public Class modEnvia
 
         gDbSys.Close()
         gFunCancelaNFE = False
-        vMsgErro = dsRetorno + "-" + vsRetorno1
+        vMsgErro = dsRetorno + "-" + vsMotivo
         vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)
         Exit Function
 

@@ -403,9 +403,7 @@ Partial Public Class modEnvia
                     wsProxy.nfeCabecMsgValue = cabec
 
                     '#Envia o pedido para o webservice
-                    Dim sresultado As String
 
-                    sresultado = String.Empty
                     Try
                         ' oRetorno is late-bound, so the GetElementsByTagName calls are resolved
                         ' at run time. Item(0) is the lote status. When it is 128, Item(1) is the

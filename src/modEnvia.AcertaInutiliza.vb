@@ -31,16 +31,12 @@ Partial Public Class modEnvia
 
 
         Dim sNomeArq As String
-        Dim sNomeArqNFe As String
 
 
-        Dim cCodext As String
         dStrPathPro = My.Computer.FileSystem.SpecialDirectories.ProgramFiles & "\ValvoRio"
         Dim sPathPro As String
         sPathPro = gFunPegaRegistro("Path", dStrPathPro, gnSeqEmp)
 
-        sNomeArqNFe = ""
-        cCodext = ""
 
         Dim vNomeSchema As String
 
@@ -67,23 +63,23 @@ Partial Public Class modEnvia
 
             Dim xchNFe As String
 
-            Dim sFunViewNF1 As String
+            Dim sSqlNota As String
             ' The first 44 characters of the file name are taken as the access key, so files must
             ' be named "<key>-nfe_tmp.xml".
             xchNFe = Mid(sArquivo, 1, 44)
             sNomeArq = xchNFe & "-nfe.xml"
-            sFunViewNF1 = ""
+            sSqlNota = ""
 
-            sFunViewNF1 = sFunViewNF1 & "SELECT "
-            sFunViewNF1 = sFunViewNF1 & "   A.vnProt, "
-            sFunViewNF1 = sFunViewNF1 & "   A.dhRecbto, "
-            sFunViewNF1 = sFunViewNF1 & "   A.digVal, "
-            sFunViewNF1 = sFunViewNF1 & "   A.MotivoNFe "
-            sFunViewNF1 = sFunViewNF1 & "FROM "
-            sFunViewNF1 = sFunViewNF1 & "   StMovNotaVda A "
-            sFunViewNF1 = sFunViewNF1 & "WHERE "
-            sFunViewNF1 = sFunViewNF1 & "   A.ChaveAcesso = '" & Replace(xchNFe, "'", "''") & "' "
-            If gSubOpenDynaset(gDbSys, sFunViewNF1, rsSQL_Nota) Then
+            sSqlNota = sSqlNota & "SELECT "
+            sSqlNota = sSqlNota & "   A.vnProt, "
+            sSqlNota = sSqlNota & "   A.dhRecbto, "
+            sSqlNota = sSqlNota & "   A.digVal, "
+            sSqlNota = sSqlNota & "   A.MotivoNFe "
+            sSqlNota = sSqlNota & "FROM "
+            sSqlNota = sSqlNota & "   StMovNotaVda A "
+            sSqlNota = sSqlNota & "WHERE "
+            sSqlNota = sSqlNota & "   A.ChaveAcesso = '" & Replace(xchNFe, "'", "''") & "' "
+            If gSubOpenDynaset(gDbSys, sSqlNota, rsSQL_Nota) Then
 
                 ' When no row matches the key, the temporary file is left in place and no output
                 ' is written.

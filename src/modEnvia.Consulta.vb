@@ -240,7 +240,6 @@ Partial Public Class modEnvia
             ' Strict Off.
             Servico.nfeCabecMsgValue = Cabecalho
 
-            Dim tmpRetorno As String = String.Empty
 
             Try
 

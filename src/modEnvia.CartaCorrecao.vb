@@ -92,7 +92,7 @@ Partial Public Class modEnvia
 
         'Cria o certificado para fazer a assinatura digital
         '****************************************************
-        Dim x59 As New System.Security.Cryptography.X509Certificates.X509Certificate2
+        Dim vCertificado As New System.Security.Cryptography.X509Certificates.X509Certificate2
 
         Dim sMsgErro As String = ""
         Dim sChvAcesso As String = ""
@@ -248,9 +248,9 @@ Partial Public Class modEnvia
 
         vSN = gFunPegaRegistro("cert", "", gnSeqEmp)
 
-        'Bloco de código onde é atribuído o certificado digital "x59" apartir do Numero serial configurado "vSN"
+        'Bloco de código onde é atribuído o certificado digital "vCertificado" apartir do Numero serial configurado "vSN"
         '*******************************************************************************
-        x59 = cert.BuscaNome(vSN, sMsgErro)
+        vCertificado = cert.BuscaNome(vSN, sMsgErro)
         ' On a certificate lookup error, the stored serial for this company is cleared so the next
         ' run does not reuse it.
         If sMsgErro <> "" Then
@@ -264,7 +264,7 @@ Partial Public Class modEnvia
 
         'Assinando o arquivo XML
         '*******************************************************************************
-        nRetIni = AssDig.Assinar(sStrCCe, "infEvento", x59)
+        nRetIni = AssDig.Assinar(sStrCCe, "infEvento", vCertificado)
         ' Only a zero return from Assinar writes the signed event and the batch file. Any other
         ' value stops here with the signing error.
         If nRetIni = 0 Then
@@ -320,7 +320,7 @@ Partial Public Class modEnvia
         Dim Rec As New RecepcaoEvento()
 
         ' The web service call uses the same certificate that signed the event.
-        Rec.ClientCertificates.Add(x59)
+        Rec.ClientCertificates.Add(vCertificado)
 
         Dim cabec As New nfeCabecMsg()
 
@@ -330,9 +330,8 @@ Partial Public Class modEnvia
 
         Rec.nfeCabecMsgValue = cabec
 
-        Dim ret As String = String.Empty
         Dim retcodigo As String
-        Dim retmenssagem As String
+        Dim retmensagem As String
         Dim retprotocolo As String
         Dim sLogXML_Ret As String
         Dim sArqRetWS As Object
@@ -347,7 +346,7 @@ Partial Public Class modEnvia
 
             ' A reply missing cStat or xMotivo raises an exception and is reported through Catch.
             retcodigo = retEve.GetElementsByTagName("cStat").Item(0).InnerText
-            retmenssagem = retEve.GetElementsByTagName("xMotivo").Item(0).InnerText
+            retmensagem = retEve.GetElementsByTagName("xMotivo").Item(0).InnerText
 
             ' The first cStat/xMotivo pair in the reply belongs to the batch. Only when it is 128
             ' is there a second pair, Item(1), carrying the event's own result, which overwrites
@@ -355,14 +354,14 @@ Partial Public Class modEnvia
             If retcodigo = "128" Then 'Lote de Evento Processado
                 sLogXML_Ret = retEve.InnerXml
                 retcodigo = retEve.GetElementsByTagName("cStat").Item(1).InnerText
-                retmenssagem = retEve.GetElementsByTagName("xMotivo").Item(1).InnerText
+                retmensagem = retEve.GetElementsByTagName("xMotivo").Item(1).InnerText
 
                 vSql = ""
                 vSql = vSql & "UPDATE "
                 vSql = vSql & "   StMovNotaVdaEvento "
                 vSql = vSql & "SET "
                 vSql = vSql & "   cStat   = '" & gFunTrataAspa(retcodigo) & "', "
-                vSql = vSql & "   xMotivo = '" & gFunTrataAspa(retmenssagem) & "' "
+                vSql = vSql & "   xMotivo = '" & gFunTrataAspa(retmensagem) & "' "
                 vSql = vSql & "WHERE "
                 vSql = vSql & "   SeqReg = " & Trim(vSeqReg) & " "
 
@@ -408,7 +407,7 @@ Partial Public Class modEnvia
 
                             'Gravou retorno, então vamos atualizar o XML de banco
                             gFunTransmiteCCe = True
-                            vMsgErro = retcodigo & "-" & retmenssagem
+                            vMsgErro = retcodigo & "-" & retmensagem
                             vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)
 
                             'Gravar o arquivo XML do Retorno, e Lote Assinado em Disco
@@ -476,7 +475,7 @@ Partial Public Class modEnvia
 
                                 gDbSys.Close()
                                 gFunTransmiteCCe = False
-                                vMsgErro = retcodigo & "-" & retmenssagem
+                                vMsgErro = retcodigo & "-" & retmensagem
                                 vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)
                             End If
 
@@ -484,7 +483,7 @@ Partial Public Class modEnvia
 
                             gDbSys.Close()
                             gFunTransmiteCCe = False
-                            vMsgErro = retcodigo & "-" & retmenssagem
+                            vMsgErro = retcodigo & "-" & retmensagem
                             vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)
                         End If
 
@@ -495,7 +494,7 @@ Partial Public Class modEnvia
 
                 gDbSys.Close()
                 gFunTransmiteCCe = False
-                vMsgErro = retcodigo & "-" & retmenssagem
+                vMsgErro = retcodigo & "-" & retmensagem
                 vMsgErro = gFunMsgErro(vMsgErro, mnTipAmb, vVerPro)
             End If
         Catch ex As Exception

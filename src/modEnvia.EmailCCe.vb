@@ -168,9 +168,9 @@ Partial Public Class modEnvia
 
         lsEmail = gFunPegaPalDelimitado(lsTo, ";")
 
-        Dim lbSenidoSucessoMail As Boolean
+        Dim lbEnviadoSucessoMail As Boolean
 
-        lbSenidoSucessoMail = True
+        lbEnviadoSucessoMail = True
 
         ' One message is sent per address taken from the ";" list. The loop ends when the helper
         ' returns an empty word.
@@ -179,27 +179,27 @@ Partial Public Class modEnvia
                         lsCodNot & " emitida por " & lsNomEmp
 
             lsBody = ""
-            lsBody = lsBody & "Prezado Cliente, " & Chr(13) & Chr(10)
-            lsBody = lsBody & Chr(13) & Chr(10)
+            lsBody = lsBody & "Prezado Cliente, " & vbCrLf
+            lsBody = lsBody & vbCrLf
 
             lsBody = lsBody & "Você está recebendo a carta de Correção Eletrônica referente a NFe " & _
-                              lsCodNot & " de " & lsNomEmp & ". " & Chr(13) & Chr(10)
+                              lsCodNot & " de " & lsNomEmp & ". " & vbCrLf
 
             lsBody = lsBody & "Anexo à este e-mail você está recebendo o arquivo XML da Carta de Correção Eletrônica. " & _
                               "Este arquivo deve ser armazenado eletronicamente por sua empresa pelo prazo de 05 (cinco) anos, " & _
                               "conforme previsto na legislação tributária (Art. 173 do Código Tributário Nacional e § 4º da Lei 5.172 de 25/10/1966). " & _
-                              Chr(13) & Chr(10)
+                              vbCrLf
 
 
             lsBody = lsBody & "Para se certificar que esta NF-e é válida, queira por favor consultar sua autenticidade no site nacional do projeto NF-e" & _
-                                    " (www.nfe.fazenda.gov.br), utilizando a chave de acesso: " & lsChaveNfe & "." & Chr(13) & Chr(10)
+                                    " (www.nfe.fazenda.gov.br), utilizando a chave de acesso: " & lsChaveNfe & "." & vbCrLf
 
 
-            lsBody = lsBody & Chr(13) & Chr(10)
+            lsBody = lsBody & vbCrLf
 
-            lsBody = lsBody & Chr(13) & Chr(10)
-            lsBody = lsBody & "Atenciosamente," & Chr(13) & Chr(10)
-            lsBody = lsBody & Chr(13) & Chr(10)
+            lsBody = lsBody & vbCrLf
+            lsBody = lsBody & "Atenciosamente," & vbCrLf
+            lsBody = lsBody & vbCrLf
 
             lsBody = lsBody & lsNomEmp
 
@@ -207,7 +207,7 @@ Partial Public Class modEnvia
             ' Leaving the loop here skips every remaining address and makes the function return
             ' False.
             If lsSmtp = "" Then
-                lbSenidoSucessoMail = False
+                lbEnviadoSucessoMail = False
                 MsgBox("Servidor de SMTP não configurado")
                 Exit Do
             End If
@@ -215,13 +215,13 @@ Partial Public Class modEnvia
             ' The port is checked only here, not in the earlier check, so an empty port fails
             ' inside the loop.
             If lsSmtpPort = "" Then
-                lbSenidoSucessoMail = False
+                lbEnviadoSucessoMail = False
                 MsgBox("Porta de SMTP não configurado")
                 Exit Do
             End If
 
             If lsEMailFrom = "" Then
-                lbSenidoSucessoMail = False
+                lbEnviadoSucessoMail = False
                 MsgBox("Email origem, não configurado")
                 Exit Do
             End If
@@ -265,7 +265,7 @@ Partial Public Class modEnvia
                 lsMsg.To.Add(New System.Net.Mail.MailAddress(lsEmail))
                 Emailclient.Send(lsMsg)
             Catch ex As Exception
-                lbSenidoSucessoMail = False
+                lbEnviadoSucessoMail = False
                 MsgBox(ex.Message)
             End Try
             lsMsg.Dispose()
@@ -274,7 +274,7 @@ Partial Public Class modEnvia
             lsEmail = gFunPegaPalDelimitado(lsTo, ";")
         Loop
 
-        mSubEnviaEmailCCe = lbSenidoSucessoMail
+        mSubEnviaEmailCCe = lbEnviadoSucessoMail
 
 
     End Function
